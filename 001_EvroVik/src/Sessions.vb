@@ -1,0 +1,74 @@
+''' <summary>
+''' Holds one call line's state. mSessionId 0 and a StartCollTime of Nothing are the values Reset
+''' restores.
+''' </summary>
+Public Class Sessions
+    Dim mSessionId As Long = 0
+    Dim mHoldState As Boolean = False
+    Dim mSessionState As Boolean = False
+    Dim mRecvCallState As Boolean = False
+    Dim mAnsverState As Boolean = False
+    Dim CollTime As String
+    Dim StartCollTime As Date
+    Public Function GetCollTime() As String
+        ' Never answered since the last Reset, so no duration is shown.
+        If mAnsverState = False And StartCollTime = Nothing Then
+            Return ""
+        ElseIf mAnsverState = False And StartCollTime <> Nothing Then
+            Return CollTime
+        Else
+            ' Live duration as mm:ss from the TimeSpan's Minutes and Seconds parts. For example,
+            ' 125 seconds gives "02:05". Minutes is only the 0-59 part, so whole hours do not
+            ' appear.
+            Return IIf(DateAndTime.Now.Subtract(StartCollTime).Minutes > 9, DateAndTime.Now.Subtract(StartCollTime).Minutes, "0" & DateAndTime.Now.Subtract(StartCollTime).Minutes) & ":" & IIf(DateAndTime.Now.Subtract(StartCollTime).Seconds > 9, DateAndTime.Now.Subtract(StartCollTime).Seconds, "0" & DateAndTime.Now.Subtract(StartCollTime).Seconds)
+        End If
+    End Function
+    Public Sub SetSessionId(ByVal sessionId As Long)
+        mSessionId = sessionId
+    End Sub
+    Public Function GetSessionId() As Long
+        Return mSessionId
+    End Function
+    Public Sub SetSessionState(ByVal sessionState As Boolean)
+        mSessionState = sessionState
+    End Sub
+    Public Function GetSessionState() As Boolean
+        Return mSessionState
+    End Function
+    Public Sub SetRecvCallState(ByVal recvState As Boolean)
+        mRecvCallState = recvState
+    End Sub
+    Public Function GetRecvCallState() As Boolean
+        Return mRecvCallState
+    End Function
+    Public Sub SetHoldState(ByVal holdState As Boolean)
+        mHoldState = holdState
+    End Sub
+    Public Function GetHoldState() As Boolean
+        Return mHoldState
+    End Function
+    Public Sub SetAnsverState(ByVal AnsverState As Boolean)
+        mAnsverState = AnsverState
+        ' True starts the clock. False stores the formatted elapsed time in CollTime for
+        ' GetCollTime to return later.
+        If AnsverState = True Then
+            StartCollTime = DateTime.Now
+        Else
+            CollTime = IIf(DateAndTime.Now.Subtract(StartCollTime).Minutes > 9, DateAndTime.Now.Subtract(StartCollTime).Minutes, "0" & DateAndTime.Now.Subtract(StartCollTime).Minutes) & ":" & IIf(DateAndTime.Now.Subtract(StartCollTime).Seconds > 9, DateAndTime.Now.Subtract(StartCollTime).Seconds, "0" & DateAndTime.Now.Subtract(StartCollTime).Seconds)
+        End If
+    End Sub
+    Public Function GetAnsverState() As Boolean
+        Return mAnsverState
+    End Function
+    Public Sub Reset()
+        mSessionState = False
+        mRecvCallState = False
+        mHoldState = False
+        mAnsverState = False
+        mSessionId = 0
+        ' With Option Strict off, 0 becomes the string "0". GetCollTime still returns "" because
+        ' StartCollTime is cleared next.
+        CollTime = 0
+        StartCollTime = Nothing
+    End Sub
+End Class

@@ -1,0 +1,28 @@
+#!/usr/bin/env bash
+# The host's setup for the program, its tests and its stand-ins (run as root): Debian's packages,
+# the Run key that Dialog1 opens (Mono keeps HKLM under /etc/mono/registry), the names the code
+# calls mapped to 127.0.0.1, and a certificate for sms.voip-provider.example that Mono trusts.
+set -eu
+here=$(cd "$(dirname "$0")" && pwd)
+need=""
+for p in mono-complete xvfb kamailio gcc openssl ca-certificates; do
+    dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
+done
+if [ -n "$need" ]; then
+    apt-get update
+    DEBIAN_FRONTEND=noninteractive apt-get install -y $need
+fi
+mkdir -p /etc/mono/registry/LocalMachine/software/microsoft/windows/currentversion/run
+for name in voip-provider.example cp.softphone-vendor.example sms.voip-provider.example softphone-vendor.example; do
+    grep -q "[[:space:]]$name\$" /etc/hosts || echo "127.0.0.1 $name" >> /etc/hosts
+done
+cert=/usr/local/share/ca-certificates/sms.voip-provider.example.crt
+if [ ! -f "$here/sms.voip-provider.example.pfx" ] || [ ! -f "$cert" ]; then
+    tmp=$(mktemp -d)
+    openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=sms.voip-provider.example" \
+        -addext "subjectAltName=DNS:sms.voip-provider.example" -keyout "$tmp/key.pem" -out "$tmp/cert.pem"
+    openssl pkcs12 -export -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1 -passout pass: -inkey "$tmp/key.pem" -in "$tmp/cert.pem" -out "$here/sms.voip-provider.example.pfx"
+    cp "$tmp/cert.pem" "$cert"
+    update-ca-certificates
+    rm -rf "$tmp"
+fi

@@ -353,6 +353,7 @@ Namespace PortSIP
         Private ReadOnly _registerCallId As String = NewId()
         Private _registerCSeq As Integer
         Private _registerTimer As Timer
+        Private _closed As Boolean
         Private Shared _nextSession As Integer = 0
         Private Shared ReadOnly Random As New Random()
         Private ReadOnly Names As New Dictionary(Of Integer, String) From {{0, "PCMU"}, {4, "G723"}, {8, "PCMA"}, {18, "G729"}, {97, "iLBC"}}
@@ -389,6 +390,7 @@ Namespace PortSIP
         Public Sub Close()
             SyncLock Me
                 If _registerTimer IsNot Nothing Then _registerTimer.Dispose()
+                _closed = True
                 _sip.Close()
                 _rtp.Close()
             End SyncLock
@@ -483,16 +485,16 @@ Namespace PortSIP
                 If cseq <> _registerCSeq Then Return
                 _registerCSeq += 1
             End SyncLock
-            Raise(Sub(cb) cb.onRegisterFailure(cb.CallbackObject, 408, "Request Timeout"))
+            Raise(Sub(cb) cb.onRegisterFailure?.Invoke(cb.CallbackObject, 408, "Request Timeout"))
         End Sub
 
         Private Sub OnRegisterResponse(ByVal res As SipMessage)
             If res.Code < 200 Or CInt(res.CSeq.Split(" "c)(0)) <> _registerCSeq Or res.Header("Contact") Is Nothing And res.Code = 200 Then Return
             _registerCSeq += 1
             If res.Code < 300 Then
-                Raise(Sub(cb) cb.onRegisterSuccess(cb.CallbackObject, res.Code, res.Reason))
+                Raise(Sub(cb) cb.onRegisterSuccess?.Invoke(cb.CallbackObject, res.Code, res.Reason))
             Else
-                Raise(Sub(cb) cb.onRegisterFailure(cb.CallbackObject, res.Code, res.Reason))
+                Raise(Sub(cb) cb.onRegisterFailure?.Invoke(cb.CallbackObject, res.Code, res.Reason))
             End If
         End Sub
 #End Region
@@ -633,13 +635,13 @@ Namespace PortSIP
             If res.Code < 200 Then
                 If c.Ended Or c.Answered Then Return
                 If res.Code = 100 And c.Referrer Is Nothing Then
-                    Raise(Sub(cb) cb.onInviteTrying(cb.CallbackObject, sid, LocalUri, SipMessage.Uri(c.RemoteHeader)))
+                    Raise(Sub(cb) cb.onInviteTrying?.Invoke(cb.CallbackObject, sid, LocalUri, SipMessage.Uri(c.RemoteHeader)))
                 ElseIf res.Code = 180 Or res.Code = 183 Then
                     If res.Body <> "" Then ReadSdp(c, res.Body)
                     If c.Referrer IsNot Nothing Then
-                        Raise(Sub(cb) cb.onTransferRinging(cb.CallbackObject, sid, False))
+                        Raise(Sub(cb) cb.onTransferRinging?.Invoke(cb.CallbackObject, sid, False))
                     Else
-                        Raise(Sub(cb) cb.onInviteRinging(cb.CallbackObject, sid, res.Body <> "", False, c.Codec, ""))
+                        Raise(Sub(cb) cb.onInviteRinging?.Invoke(cb.CallbackObject, sid, res.Body <> "", False, c.Codec, ""))
                     End If
                 End If
             ElseIf res.Code < 300 Then
@@ -657,9 +659,9 @@ Namespace PortSIP
                     InDialog(c, "BYE", "", "")
                 ElseIf c.Referrer IsNot Nothing Then
                     EndTransfer(c, res, True)
-                    Raise(Sub(cb) cb.onPASVTransferSuccess(cb.CallbackObject, sid, False))
+                    Raise(Sub(cb) cb.onPASVTransferSuccess?.Invoke(cb.CallbackObject, sid, False))
                 Else
-                    Raise(Sub(cb) cb.onInviteAnswered(cb.CallbackObject, sid, False, res.Code, res.Reason, c.Codec, ""))
+                    Raise(Sub(cb) cb.onInviteAnswered?.Invoke(cb.CallbackObject, sid, False, res.Code, res.Reason, c.Codec, ""))
                 End If
             Else
                 Ack(c, res)
@@ -667,15 +669,15 @@ Namespace PortSIP
                 If c.Ended Then Return
                 If res.Code < 400 And res.Header("Contact") IsNot Nothing Then
                     Dim target As String = SipMessage.Uri(res.Header("Contact"))
-                    Raise(Sub(cb) cb.onInviteBeginingForward(cb.CallbackObject, target))
+                    Raise(Sub(cb) cb.onInviteBeginingForward?.Invoke(cb.CallbackObject, target))
                     c.CSeq += 1
                     SendInvite(c, target)
                 ElseIf c.Referrer IsNot Nothing Then
                     EndTransfer(c, res, False)
-                    Raise(Sub(cb) cb.onPASVTransferFailure(cb.CallbackObject, sid, res.Code, res.Reason))
+                    Raise(Sub(cb) cb.onPASVTransferFailure?.Invoke(cb.CallbackObject, sid, res.Code, res.Reason))
                 Else
                     Forget(c)
-                    Raise(Sub(cb) cb.onInviteFailure(cb.CallbackObject, sid, res.Code, res.Reason))
+                    Raise(Sub(cb) cb.onInviteFailure?.Invoke(cb.CallbackObject, sid, res.Code, res.Reason))
                 End If
             End If
         End Sub
@@ -729,7 +731,9 @@ Namespace PortSIP
                 Try
                     data = _sip.Receive(from)
                 Catch ex As Exception
-                    Return
+                    ' An ICMP "port unreachable" for an earlier send lands here too.
+                    If _closed Then Return
+                    Continue Do
                 End Try
                 Try
                     Dim m As SipMessage = SipMessage.Parse(Encoding.UTF8.GetString(data))
@@ -749,7 +753,9 @@ Namespace PortSIP
                 Try
                     data = _rtp.Receive(from)
                 Catch ex As Exception
-                    Return
+                    ' An ICMP "port unreachable" for an earlier send lands here too.
+                    If _closed Then Return
+                    Continue Do
                 End Try
                 If data.Length < 16 Then Continue Do
                 SyncLock Me
@@ -759,7 +765,7 @@ Namespace PortSIP
                     c.LastDtmfStamp = stamp
                     Dim sid As Integer = c.SessionId
                     Dim tone As Integer = data(12)
-                    Raise(Sub(cb) cb.onRecvDtmfTone(cb.CallbackObject, sid, tone))
+                    Raise(Sub(cb) cb.onRecvDtmfTone?.Invoke(cb.CallbackObject, sid, tone))
                 End SyncLock
             Loop
         End Sub
@@ -794,7 +800,7 @@ Namespace PortSIP
                     If c.Ended OrElse Not _calls.ContainsKey(c.SessionId) OrElse _calls(c.SessionId) IsNot c Then Return
                     Forget(c)
                     Dim sid As Integer = c.SessionId
-                    Raise(Sub(cb) cb.onInviteClosed(cb.CallbackObject, sid))
+                    Raise(Sub(cb) cb.onInviteClosed?.Invoke(cb.CallbackObject, sid))
                 Case "REFER"
                     If c Is Nothing OrElse Not c.Answered Or req.Header("Refer-To") Is Nothing Then
                         Respond(req, 481, "Call/Transaction Does Not Exist")
@@ -807,10 +813,10 @@ Namespace PortSIP
                     Dim body As New StringBuilder(req.Body)
                     If c IsNot Nothing Then
                         Dim sid As Integer = c.SessionId
-                        Raise(Sub(cb) cb.onRecvMessage(cb.CallbackObject, sid, body))
+                        Raise(Sub(cb) cb.onRecvMessage?.Invoke(cb.CallbackObject, sid, body))
                     Else
                         Dim from As String = req.Header("From")
-                        Raise(Sub(cb) cb.onRecvPagerMessage(cb.CallbackObject, SipMessage.Uri(from), SipMessage.DisplayName(from), body))
+                        Raise(Sub(cb) cb.onRecvPagerMessage?.Invoke(cb.CallbackObject, SipMessage.Uri(from), SipMessage.DisplayName(from), body))
                     End If
                 Case "INFO"
                     If c Is Nothing Then
@@ -820,11 +826,11 @@ Namespace PortSIP
                     Respond(req, 200, "OK")
                     Dim sid As Integer = c.SessionId
                     Dim body As New StringBuilder(req.Body)
-                    Raise(Sub(cb) cb.onRecvInfo(cb.CallbackObject, sid, body))
+                    Raise(Sub(cb) cb.onRecvInfo?.Invoke(cb.CallbackObject, sid, body))
                 Case "OPTIONS"
                     Respond(req, 200, "OK", "", "Allow: INVITE, ACK, CANCEL, BYE, REFER, MESSAGE, INFO, OPTIONS, NOTIFY" & vbCrLf & "Accept: application/sdp" & vbCrLf)
                     Dim text As New StringBuilder(req.Text)
-                    Raise(Sub(cb) cb.onRecvOptions(cb.CallbackObject, text))
+                    Raise(Sub(cb) cb.onRecvOptions?.Invoke(cb.CallbackObject, text))
                 Case "NOTIFY"
                     Respond(req, 200, "OK")
                     If (req.Header("Event") & "").StartsWith("message-summary") Then MessageSummary(req.Body)
@@ -848,7 +854,7 @@ Namespace PortSIP
             Dim sid As Integer = c.SessionId
             Dim from As String = req.Header("From")
             Dim [to] As String = req.Header("To")
-            Raise(Sub(cb) cb.onInviteIncoming(cb.CallbackObject, sid, SipMessage.AddressOfRecord(SipMessage.Uri(from)), SipMessage.DisplayName(from),
+            Raise(Sub(cb) cb.onInviteIncoming?.Invoke(cb.CallbackObject, sid, SipMessage.AddressOfRecord(SipMessage.Uri(from)), SipMessage.DisplayName(from),
                                               SipMessage.AddressOfRecord(SipMessage.Uri([to])), SipMessage.DisplayName([to]), c.Codec, "", False))
         End Sub
 
@@ -860,11 +866,11 @@ Namespace PortSIP
             Dim sid As Integer = c.SessionId
             Dim hold As Boolean = direction = "sendonly" Or direction = "inactive"
             If hold And Not c.OnHold Then
-                Raise(Sub(cb) cb.onRemoteHold(cb.CallbackObject, sid))
+                Raise(Sub(cb) cb.onRemoteHold?.Invoke(cb.CallbackObject, sid))
             ElseIf c.OnHold And direction = "sendrecv" Then
-                Raise(Sub(cb) cb.onRemoteUnHold(cb.CallbackObject, sid))
+                Raise(Sub(cb) cb.onRemoteUnHold?.Invoke(cb.CallbackObject, sid))
             Else
-                Raise(Sub(cb) cb.onInviteUpdated(cb.CallbackObject, sid, False, c.Codec, ""))
+                Raise(Sub(cb) cb.onInviteUpdated?.Invoke(cb.CallbackObject, sid, False, c.Codec, ""))
             End If
             c.OnHold = hold
         End Sub
@@ -873,7 +879,7 @@ Namespace PortSIP
         Private Sub Transfer(ByVal old As SipCall, ByVal req As SipMessage)
             Dim target As String = SipMessage.Uri(req.Header("Refer-To"))
             Dim sid As Integer = old.SessionId
-            Raise(Sub(cb) cb.onTransferTrying(cb.CallbackObject, sid, target))
+            Raise(Sub(cb) cb.onTransferTrying?.Invoke(cb.CallbackObject, sid, target))
             old.ReferCSeq = CInt(req.CSeq.Split(" "c)(0))
             Dim c As New SipCall With {.SessionId = sid, .Referrer = old}
             _calls(sid) = c
@@ -889,9 +895,9 @@ Namespace PortSIP
                 If Not m.Success Then Continue For
                 Dim n() As Integer = {1, 2, 3, 4}.Select(Function(g) If(m.Groups(g).Success, CInt(m.Groups(g).Value), 0)).ToArray()
                 If kind = "Voice" Then
-                    Raise(Sub(cb) cb.onWaitingVoiceMessage(cb.CallbackObject, account, n(2), n(3), n(0), n(1)))
+                    Raise(Sub(cb) cb.onWaitingVoiceMessage?.Invoke(cb.CallbackObject, account, n(2), n(3), n(0), n(1)))
                 Else
-                    Raise(Sub(cb) cb.onWaitingFaxMessage(cb.CallbackObject, account, n(2), n(3), n(0), n(1)))
+                    Raise(Sub(cb) cb.onWaitingFaxMessage?.Invoke(cb.CallbackObject, account, n(2), n(3), n(0), n(1)))
                 End If
             Next
         End Sub

@@ -5,7 +5,7 @@
 set -eu
 here=$(cd "$(dirname "$0")" && pwd)
 need=""
-for p in mono-complete xvfb kamailio gcc openssl ca-certificates; do
+for p in mono-complete xvfb xauth kamailio gcc openssl ca-certificates iproute2; do
     dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then

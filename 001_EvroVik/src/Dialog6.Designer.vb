@@ -42,6 +42,7 @@ Partial Class Dialog6
         Me.DataGridView1.EditMode = System.Windows.Forms.DataGridViewEditMode.EditProgrammatically
         Me.DataGridView1.Location = New System.Drawing.Point(2, 1)
         Me.DataGridView1.Name = "DataGridView1"
+        Me.DataGridView1.AllowUserToAddRows = False
         Me.DataGridView1.ReadOnly = True
         Me.DataGridView1.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.DataGridView1.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.FullRowSelect

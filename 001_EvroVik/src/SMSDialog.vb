@@ -6,7 +6,7 @@ Public Class SMSDialog
         ' The sender ID is saved even on cancel.
         SetKeyString("SYSTEM", "SMSSender", Trim(NumA.Text))
         If CheckBox1.Checked = False Then TextBox1.Text = ""
-        RESULTAT.Text = "" : NumB.Text = "" : Me.Hide()
+        RESULTAT.Text = "" : NumB.Text = "" : Me.DialogResult = DialogResult.Cancel
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         ' Input is locked during the blocking request. Every exit, including each GoTo 1 after a

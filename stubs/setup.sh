@@ -3,7 +3,6 @@
 # the Run key that Dialog1 opens (Mono keeps HKLM under /etc/mono/registry), the names the code
 # calls mapped to 127.0.0.1, and a certificate for sms.voip-provider.example that Mono trusts.
 set -eu
-here=$(cd "$(dirname "$0")" && pwd)
 need=""
 for p in mono-complete xvfb xauth kamailio gcc openssl ca-certificates iproute2; do
     dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
@@ -16,13 +15,17 @@ mkdir -p /etc/mono/registry/LocalMachine/software/microsoft/windows/currentversi
 for name in voip-provider.example cp.softphone-vendor.example sms.voip-provider.example softphone-vendor.example; do
     grep -q "[[:space:]]$name\$" /etc/hosts || echo "127.0.0.1 $name" >> /etc/hosts
 done
+# The key stays on this machine, outside the checkout, so every checkout serves the one certificate
+# that Mono was told to trust.
+pfx=/usr/local/share/evrovik/sms.voip-provider.example.pfx
 cert=/usr/local/share/ca-certificates/sms.voip-provider.example.crt
-if [ ! -f "$here/sms.voip-provider.example.pfx" ] || [ ! -f "$cert" ]; then
+if [ ! -f "$pfx" ] || [ ! -f "$cert" ]; then
     tmp=$(mktemp -d)
     openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=sms.voip-provider.example" \
         -addext "subjectAltName=DNS:sms.voip-provider.example" -keyout "$tmp/key.pem" -out "$tmp/cert.pem"
-    openssl pkcs12 -export -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1 -passout pass: -inkey "$tmp/key.pem" -in "$tmp/cert.pem" -out "$here/sms.voip-provider.example.pfx"
+    mkdir -p "$(dirname "$pfx")"
+    openssl pkcs12 -export -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1 -passout pass: -inkey "$tmp/key.pem" -in "$tmp/cert.pem" -out "$pfx"
     cp "$tmp/cert.pem" "$cert"
-    update-ca-certificates
+    update-ca-certificates --fresh
     rm -rf "$tmp"
 fi

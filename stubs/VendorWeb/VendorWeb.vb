@@ -2,9 +2,10 @@
 ' (cp.softphone-vendor.example/sphone.aspx: p=1 balance, p=2 new account, p=4 account page,
 ' p=5 update check, and its website) and the SMS provider's (sms.voip-provider.example/sphone.aspx,
 ' p=3). It serves both on 127.0.0.1, port 80 and port 443 with the certificate that setup.sh
-' makes, and reads each request's "l" with the program's own DecryptStr. Accounts
-' (number=password=balance) are kept in accounts.txt and sent messages in outbox.txt, in the data
-' folder (--data, the current folder by default); --newest sets the newest version (2.04).
+' makes and keeps in /usr/local/share/evrovik, and reads each request's "l" with the program's
+' own DecryptStr. Accounts (number=password=balance) are kept in accounts.txt and sent messages
+' in outbox.txt, in the data folder (--data, the current folder by default); --newest sets the
+' newest version (2.04).
 Imports System.Globalization
 Imports System.IO
 Imports System.Net
@@ -28,7 +29,7 @@ Module VendorWeb
         Next
         Directory.CreateDirectory(DataFolder)
         If Not File.Exists(AccountsFile) Then File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "accounts.txt"), AccountsFile)
-        Certificate = New X509Certificate2(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sms.voip-provider.example.pfx"), "")
+        Certificate = New X509Certificate2("/usr/local/share/evrovik/sms.voip-provider.example.pfx", "")
         Dim listeners As TcpListener() = {New TcpListener(IPAddress.Loopback, http), New TcpListener(IPAddress.Loopback, https)}
         For Each l As TcpListener In listeners
             l.Start()

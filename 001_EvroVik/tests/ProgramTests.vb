@@ -46,7 +46,7 @@ Public Class ProgramTests
         Assert.Equal("abc_12", DecryptStr(secret))
         Assert.NotEqual(secret, EncryptStr("abc_12"))
         Assert.Equal("", DecryptStr("abc_12"))
-        Assert.Equal("", DecryptStr(secret.Substring(0, 32) & "00" & secret.Substring(34)))
+        Assert.Equal("", DecryptStr(If(secret.StartsWith("00"), "01", "00") & secret.Substring(2)))
     End Sub
 
     <Fact>

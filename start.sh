@@ -3,8 +3,8 @@
 # vendor and the SMS provider (each only when not running yet, and stopped again when the
 # program ends), under Xvfb when there is no display.
 #   ./start.sh            the program in its build folder, with the settings file there
-#   ./start.sh FOLDER     a copy of the program in FOLDER, with HOME=FOLDER/home: a second copy
-#                         can run beside the first
+#   ./start.sh FOLDER     a copy of the program in FOLDER, with HOME and TMPDIR in FOLDER: a second
+#                         copy can run beside the first (Mono's single-instance pipe is in TMPDIR)
 #   NEWEST=2.05 ./start.sh   the web stand-in knows a newer version than the program's 2.04
 set -eu
 root=$(cd "$(dirname "$0")" && pwd)
@@ -12,10 +12,12 @@ bash "$root/stubs/setup.sh" >/dev/null
 dotnet build "$root/stubs/VendorWeb/VendorWeb.vbproj" >/dev/null
 app="$root/001_EvroVik/src/bin/Debug/net48"
 if [ $# -gt 0 ]; then
-    mkdir -p "$1/home"
-    cp -r "$app/." "$1/"
+    mkdir -p "$1/home" "$1/tmp"
+    for f in "$app"/*; do
+        [ "$(basename "$f")" = EvroVik.ini ] || cp -r "$f" "$1/"
+    done
     app=$(cd "$1" && pwd)
-    export HOME="$app/home"
+    export HOME="$app/home" TMPDIR="$app/tmp"
 fi
 pids=""
 trap '[ -z "$pids" ] || kill $pids' EXIT

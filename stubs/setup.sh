@@ -4,7 +4,7 @@
 # calls mapped to 127.0.0.1, and a certificate for sms.voip-provider.example that Mono trusts.
 set -eu
 need=""
-for p in mono-complete xvfb xauth kamailio gcc openssl ca-certificates iproute2; do
+for p in mono-complete xvfb xauth xdotool kamailio gcc openssl ca-certificates iproute2; do
     dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then

@@ -308,12 +308,11 @@ Partial Class Form1
         '
         'CollTime
         '
-        Me.CollTime.AutoSize = True
         Me.CollTime.BackColor = System.Drawing.Color.FromArgb(CType(CType(211, Byte), Integer), CType(CType(222, Byte), Integer), CType(CType(229, Byte), Integer))
         Me.CollTime.Location = New System.Drawing.Point(125, 45)
         Me.CollTime.Name = "CollTime"
         Me.CollTime.RightToLeft = System.Windows.Forms.RightToLeft.Yes
-        Me.CollTime.Size = New System.Drawing.Size(0, 13)
+        Me.CollTime.Size = New System.Drawing.Size(40, 13)
         Me.CollTime.TabIndex = 31
         Me.CollTime.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '

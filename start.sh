@@ -36,5 +36,5 @@ export MONO_IOMAP=all
 if [ -n "${DISPLAY:-}" ]; then
     mono EvroVik.exe
 else
-    xvfb-run -a -s "-screen 0 1024x768x24" mono EvroVik.exe
+    xvfb-run -a -s "-screen 0 1024x768x24" sh -c 'openbox & exec "$@"' - mono EvroVik.exe
 fi

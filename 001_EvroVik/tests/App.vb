@@ -148,6 +148,16 @@ Public Class App
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {EventArgs.Empty})
     End Sub
 
+    ''' <summary>A mouse event on a control, as the mouse gives it.</summary>
+    Public Sub Mouse(ByVal target As Control, ByVal handler As String, ByVal x As Integer, ByVal y As Integer)
+        GetType(Control).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+    End Sub
+
+    ''' <summary>A click on the content of a grid's cell.</summary>
+    Public Sub CellClick(ByVal grid As DataGridView, ByVal column As Integer, ByVal row As Integer)
+        GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(column, row)})
+    End Sub
+
     ''' <summary>Waits until the program is registered, with no call, and its balance shown.</summary>
     Public Sub WaitRegistered()
         WaitUntil(Function() _SIPLogined And flag = 0 And Run(Function() Form.Balance.Text.StartsWith("$")), 30)

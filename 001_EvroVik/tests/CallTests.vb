@@ -50,7 +50,7 @@ Public Class CallTests
     End Sub
 
     <Fact>
-    Public Sub IncomingCallRejectedWithHangUp()
+    Public Sub IncomingCallRejectedWithHangUpAndCalledBackFromTheHistory()
         Using far As New FarParty("1002")
             far.Core.call("1001", True)
             App.WaitLog(" Call incoming from ")
@@ -58,6 +58,13 @@ Public Class CallTests
             far.WaitFor("failure 486")
             Assert.Contains(" Rejected call", App.Log())
             Assert.Equal("In/NA sip:1002@voip-provider.example ", App.LastCall())
+            App.WaitRegistered()
+            App.Start(Sub() App.Form.Button19.PerformClick())
+            Dim history As Dialog6 = App.Opened(Of Dialog6)()
+            App.Run(Sub() App.CellClick(history.DataGridView1, 5, HistCount - 1))
+            far.WaitFor("incoming sip:1001@voip-provider.example")
+            far.Core.rejectCall(far.SessionId, 486, "Busy here")
+            App.WaitLog(" Call failed, Busy here")
         End Using
     End Sub
 

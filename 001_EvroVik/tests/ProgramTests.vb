@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.IO
 
 ''' <summary>Start, account dialog, keypad, settings file, phone book and history.</summary>
@@ -56,7 +57,7 @@ Public Class ProgramTests
         App.Run(Sub()
                     book.DataGridView1.Rows.Clear()
                     book.DataGridView1.Rows.Add("Иван", "79001234567")
-                    book.DataGridView1.Rows.Add("Office", "1002")
+                    book.DataGridView1.Rows.Add("Office", "1999")
                     book.Close()
                 End Sub)
         App.Run(Sub() LoadINI())
@@ -64,8 +65,11 @@ Public Class ProgramTests
         book = App.Opened(Of Dialog5)()
         Dim rows As List(Of String) = App.Run(Function() book.DataGridView1.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
                                                          Select(Function(r) CStr(r.Cells(0).Value & "|" & r.Cells(1).Value & "|" & r.Cells(3).Value)).ToList())
-        App.Run(Sub() book.Close())
-        Assert.Equal({"Иван|79001234567|Вызов", "Office|1002|Вызов"}, rows)
+        Assert.Equal({"Иван|79001234567|Вызов", "Office|1999|Вызов"}, rows)
+        App.WaitRegistered()
+        App.Run(Sub() App.CellClick(book.DataGridView1, 3, 1))
+        App.WaitLog(" Call failed, Not Found")
+        Assert.False(App.Run(Function() book.Visible))
     End Sub
 
     <Fact>
@@ -91,4 +95,149 @@ Public Class ProgramTests
         Assert.Equal(0, HistCount)
         Assert.Equal("", App.Run(Function() GetKeyStr("HISTORY", "TYP0")))
     End Sub
+
+    <Fact>
+    Public Sub AccountDialogChecksAndKeepsEveryOptionAndTheTrayIconHidesTheWindow()
+        App.WaitRegistered()
+        App.Start(Sub() App.Form.Button15.PerformClick())
+        Dim account As Dialog1 = App.Opened(Of Dialog1)()
+        Assert.Equal({"Speakers 1 (stand-in)", "Speakers 2 (stand-in)"}, App.Run(Function() account.ComboBoxSpeakers.Items.Cast(Of String)().ToArray()))
+        App.Run(Sub()
+                    account.ComboBoxSpeakers.SelectedIndex = 1
+                    account.ComboBoxMicrophones.SelectedIndex = 1
+                    account.TabControl1.SelectedIndex = 3
+                    account.ButtonTestAudio.PerformClick()
+                End Sub)
+        Assert.Equal("Остановить тест", App.Run(Function() account.ButtonTestAudio.Text))
+        App.Start(Sub()
+                      account.TextBox1.Text = "10o1"
+                      account.Button2.PerformClick()
+                  End Sub)
+        Assert.Equal("SIP-номер должен быть цифровой.", App.CloseMessageBox())
+        App.Start(Sub()
+                      account.TextBox1.Text = "1001"
+                      account.TextBox2.Text = "pass 1001"
+                      account.Button2.PerformClick()
+                  End Sub)
+        Assert.Equal("Вы указали недопустимые символы в пароле", App.CloseMessageBox())
+        Dim boxes As CheckBox() = App.Run(Function() {account.CheckBox2, account.CheckBox3, account.CheckBox4, account.CheckBox5, account.CheckBox6, account.CheckBox7, account.CheckBox8, account.CheckBox9})
+        Try
+            App.Run(Sub()
+                        account.TextBox2.Text = "pass1001"
+                        For Each box As CheckBox In boxes
+                            box.Checked = True
+                        Next
+                        account.Button2.PerformClick()
+                    End Sub)
+            Assert.Equal("Тестирование звука", App.Run(Function() account.ButtonTestAudio.Text))
+            Assert.Equal({5060, 1, 1}, {SIPPort, SpeakersID, MicrophonesID})
+            Assert.True(G711 And UseSTUNServer And SetTOP And SysTray And App.Run(Function() App.Form.NotifyIcon1.Visible))
+            For Each key As String In {"StandartSIPPort", "G711", "UseSTUN", "NotUseUpdate", "SysTray", "SetTop", "Minimize"}
+                Assert.Equal("True", App.Run(Function() GetKeyStr("SYSTEM", key)))
+            Next
+            Assert.NotNull(My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run").GetValue("EvroVik"))
+            App.WaitRegistered()
+            Dim trayClick As Reflection.MethodInfo = GetType(NotifyIcon).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            App.Run(Sub() trayClick.Invoke(App.Form.NotifyIcon1, {EventArgs.Empty}))
+            Assert.False(App.Run(Function() App.Form.Visible))
+            App.WaitUntil(Function() App.Run(Function() App.Form.WindowState) = FormWindowState.Minimized)
+            App.Run(Sub() trayClick.Invoke(App.Form.NotifyIcon1, {EventArgs.Empty}))
+            App.WaitUntil(Function() App.Run(Function() App.Form.Visible And App.Form.WindowState = FormWindowState.Normal))
+            App.Start(Sub() App.Form.Button15.PerformClick())
+            account = App.Opened(Of Dialog1)()
+            boxes = App.Run(Function() {account.CheckBox2, account.CheckBox3, account.CheckBox4, account.CheckBox5, account.CheckBox6, account.CheckBox7, account.CheckBox8, account.CheckBox9})
+            Assert.True(App.Run(Function() boxes.All(Function(b) b.Checked) And account.ComboBoxSpeakers.SelectedIndex = 1))
+        Finally
+            App.Run(Sub()
+                        For Each box As CheckBox In boxes
+                            box.Checked = False
+                        Next
+                        account.Button2.PerformClick()
+                    End Sub)
+        End Try
+        Assert.Equal(111, SIPPort)
+        Assert.Null(My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run").GetValue("EvroVik"))
+        App.WaitRegistered()
+    End Sub
+
+    <Fact>
+    Public Sub VolumeSlidersReachTheDevicesAndMuteLocksTheMicrophone()
+        App.WaitRegistered()
+        App.Run(Sub()
+                    App.Form.TrackBarSpeaker.Value = 1234
+                    App.Form.TrackBarMicrophone.Value = 4321
+                End Sub)
+        Assert.Equal({1234, 4321}, {_deviceManager.getAudioOutputVolume(SpeakersID), _deviceManager.getAudioInputVolume(MicrophonesID)})
+        Assert.Equal({"1234", "4321"}, App.Run(Function() {GetKeyStr("SYSTEM", "Speaker"), GetKeyStr("SYSTEM", "Microphone")}))
+        App.Run(Sub() App.Form.Button17.PerformClick())
+        Assert.False(App.Run(Function() App.Form.TrackBarMicrophone.Enabled))
+        App.Run(Sub() App.Form.Button17.PerformClick())
+        Assert.True(App.Run(Function() App.Form.TrackBarMicrophone.Enabled))
+    End Sub
+
+    <Fact>
+    Public Sub SkinTitleMovesAndMinimizesTheWindow()
+        Dim skin As Control = App.Form.UserControl11
+        Dim title As Control = App.Run(Function() skin.Controls.Find("Panel5", True).First())
+        Dim start As Point = App.Run(Function() App.Form.Location)
+        App.Run(Sub()
+                    App.Mouse(title, "OnMouseDown", 10, 10)
+                    App.Mouse(title, "OnMouseMove", 60, 40)
+                    App.Mouse(title, "OnMouseUp", 60, 40)
+                End Sub)
+        Assert.Equal(New Point(start.X + 50, start.Y + 30), App.Run(Function() App.Form.Location))
+        App.Run(Sub() App.Click(skin.Controls.Find("PictureBox6", True).First()))
+        App.WaitUntil(Function() App.Run(Function() App.Form.WindowState) = FormWindowState.Minimized)
+        App.Run(Sub()
+                    App.Form.WindowState = FormWindowState.Normal
+                    App.Form.Location = start
+                End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A second copy of the program, in its own folder, started as a user starts it: it opens where
+    ''' it was left, is dragged by its title with the mouse and closed with the skin's close button,
+    ''' which saves where it stands and the numbers dialed.
+    ''' </summary>
+    <Fact>
+    Public Sub SkinCloseSavesTheStateThatTheNextStartRestores()
+        Dim folder As String = Path.Combine(App.Folder, "copy")
+        Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
+        Directory.CreateDirectory(Path.Combine(folder, "sound"))
+        For Each file As String In Directory.GetFiles(bin).Where(Function(f) Not Path.GetFileName(f).StartsWith("EvroVik.Tests")).Concat(Directory.GetFiles(Path.Combine(bin, "sound")))
+            IO.File.Copy(file, file.Replace(bin, folder & "/"))
+        Next
+        IO.File.WriteAllText(Path.Combine(folder, "EvroVik.ini"), "[SYSTEM]" & vbLf & "SIP=1002" & vbLf & "Password=" & EncryptStr("pass1002") & vbLf & "Left=300" & vbLf & "Top=200" & vbLf & "Phone0=555" & vbLf)
+        Dim start As New ProcessStartInfo("mono", "EvroVik.exe") With {.UseShellExecute = False, .WorkingDirectory = folder}
+        start.EnvironmentVariables("HOME") = folder
+        start.EnvironmentVariables("TMPDIR") = folder
+        Using copy As Process = Process.Start(start)
+            Try
+                Dim window As String = ""
+                App.WaitUntil(Function()
+                                  window = XDoTool("search --onlyvisible --name ^SIP-System$").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).
+                                           FirstOrDefault(Function(w) XDoTool("getwindowgeometry " & w).Contains("Position: 300,200 "))
+                                  Return window IsNot Nothing
+                              End Function, 30)
+                XDoTool("mousemove 450 220 mousedown 1 mousemove 500 260 mouseup 1")
+                App.WaitUntil(Function() XDoTool("getwindowgeometry " & window).Contains("Position: 350,240 "))
+                XDoTool("mousemove 617 261 click 1")
+                Assert.True(copy.WaitForExit(15000))
+            Finally
+                If Not copy.HasExited Then copy.Kill()
+            End Try
+        End Using
+        Dim ini As String = IO.File.ReadAllText(Path.Combine(folder, "EvroVik.ini"))
+        Assert.Contains("Left=350" & Environment.NewLine, ini)
+        Assert.Contains("Top=240" & Environment.NewLine, ini)
+        Assert.Contains("Phone0=555" & Environment.NewLine, ini)
+    End Sub
+
+    Private Shared Function XDoTool(ByVal arguments As String) As String
+        Using tool As Process = Process.Start(New ProcessStartInfo("xdotool", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim output As String = tool.StandardOutput.ReadToEnd()
+            tool.WaitForExit()
+            Return output
+        End Using
+    End Function
 End Class

@@ -321,7 +321,6 @@ Namespace PortSIP
         Public Answered As Boolean
         Public Ended As Boolean
         Public Invite As SipMessage
-        Public InviteText As String
         Public RemoteMedia As IPEndPoint
         Public RemoteDtmfPayload As Integer = 101
         Public Codec As String = ""
@@ -569,11 +568,11 @@ Namespace PortSIP
             c.LocalHeader = """" & _displayName & """ <" & LocalUri & ">;tag=" & NewId()
             c.RemoteHeader = "<" & target & ">"
             c.RemoteTarget = target
-            c.InviteText = Request("INVITE", target, New List(Of String), c.LocalHeader, c.RemoteHeader, c.CallId, c.CSeq, "z9hG4bK" & NewId(),
-                                   "Contact: " & Contact & vbCrLf & "Content-Type: application/sdp" & vbCrLf, Sdp(OfferPayloads, LocalDtmf, "sendrecv"))
-            c.Invite = SipMessage.Parse(c.InviteText)
+            Dim invite As String = Request("INVITE", target, New List(Of String), c.LocalHeader, c.RemoteHeader, c.CallId, c.CSeq, "z9hG4bK" & NewId(),
+                                           "Contact: " & Contact & vbCrLf & "Content-Type: application/sdp" & vbCrLf, Sdp(OfferPayloads, LocalDtmf, "sendrecv"))
+            c.Invite = SipMessage.Parse(invite)
             _callsById(c.CallId) = c
-            Send(c.InviteText)
+            Send(invite)
         End Sub
 
         Public Function Answer(ByVal sessionId As Integer) As Integer

@@ -723,17 +723,25 @@ Namespace PortSIP
 #End Region
 
 #Region "Reading"
-        Private Sub ReadSip()
+        ''' <summary>
+        ''' The next datagram, or Nothing once the socket is closed. An ICMP "port unreachable" for an
+        ''' earlier send also ends a Receive, and is passed over.
+        ''' </summary>
+        Private Function Receive(ByVal socket As UdpClient) As Byte()
             Dim from As New IPEndPoint(IPAddress.Any, 0)
             Do
-                Dim data As Byte()
                 Try
-                    data = _sip.Receive(from)
+                    Return socket.Receive(from)
                 Catch ex As Exception
-                    ' An ICMP "port unreachable" for an earlier send lands here too.
-                    If _closed Then Return
-                    Continue Do
+                    If _closed Then Return Nothing
                 End Try
+            Loop
+        End Function
+
+        Private Sub ReadSip()
+            Do
+                Dim data As Byte() = Receive(_sip)
+                If data Is Nothing Then Return
                 Try
                     Dim m As SipMessage = SipMessage.Parse(Encoding.UTF8.GetString(data))
                     SyncLock Me
@@ -746,16 +754,9 @@ Namespace PortSIP
 
         ''' <summary>RFC 2833 events at our media port: one callback per key, told apart by timestamp.</summary>
         Private Sub ReadRtp()
-            Dim from As New IPEndPoint(IPAddress.Any, 0)
             Do
-                Dim data As Byte()
-                Try
-                    data = _rtp.Receive(from)
-                Catch ex As Exception
-                    ' An ICMP "port unreachable" for an earlier send lands here too.
-                    If _closed Then Return
-                    Continue Do
-                End Try
+                Dim data As Byte() = Receive(_rtp)
+                If data Is Nothing Then Return
                 If data.Length < 16 Then Continue Do
                 SyncLock Me
                     Dim c As SipCall = _calls.Values.FirstOrDefault(Function(x) x.Answered And (data(1) And &H7F) = x.RemoteDtmfPayload)

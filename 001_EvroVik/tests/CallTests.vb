@@ -37,6 +37,19 @@ Public Class CallTests
     End Sub
 
     <Fact>
+    Public Sub EscapeWhileRingingCancelsTheCall()
+        Using far As New FarParty("1002")
+            Dial("1002")
+            far.WaitFor("incoming sip:1001@voip-provider.example")
+            App.WaitLog(" Ringing...")
+            App.Run(Sub() App.Key(Keys.Escape))
+            far.WaitFor("closed")
+            Assert.Contains(" Hang up", App.Log())
+            Assert.Equal("Out/NA 1002 ", App.LastCall())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub IncomingCallAnsweredAndClosedByTheCaller()
         Using far As New FarParty("1002")
             far.SessionId = far.Core.call("1001", True)

@@ -26,17 +26,16 @@ Public Class ProgramTests
 
     <Fact>
     Public Sub KeypadAndKeyboardEditTheNumber()
-        Dim keyDown As Reflection.MethodInfo = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         App.Run(Sub()
                     App.Form.TextBoxPhoneNumber.Text = ""
                     App.Form.Button5.PerformClick()
                     App.Form.ButtonDial.Focus()
-                    keyDown.Invoke(App.Form, {New KeyEventArgs(Keys.NumPad7)})
+                    App.Key(Keys.NumPad7)
                 End Sub)
         Assert.Equal("57", App.Run(Function() App.Form.TextBoxPhoneNumber.Text))
-        App.Run(Sub() keyDown.Invoke(App.Form, {New KeyEventArgs(Keys.Back)}))
+        App.Run(Sub() App.Key(Keys.Back))
         Assert.Equal("5", App.Run(Function() App.Form.TextBoxPhoneNumber.Text))
-        App.Run(Sub() keyDown.Invoke(App.Form, {New KeyEventArgs(Keys.Delete)}))
+        App.Run(Sub() App.Key(Keys.Delete))
         Assert.Equal("", App.Run(Function() App.Form.TextBoxPhoneNumber.Text))
     End Sub
 

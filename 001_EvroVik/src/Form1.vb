@@ -173,7 +173,7 @@ Public Class Form1
         ListBoxSIPLog.Invoke(DirectCast(Function() Me.ListBoxSIPLog.SelectedIndex = Me.ListBoxSIPLog.Items.Count - 1, MethodInvoker))
         ListBoxSIPLog.Invoke(DirectCast(Function() Me.ListBoxSIPLog.SelectedIndex = -1, MethodInvoker))
         _SIPLogined = False
-        SIPUnRegister()
+        SIP_UnRegister1()
         Return 0
     End Function
 

@@ -93,8 +93,7 @@ Public Class CallTests
         SIPPort = 5999
         Try
             App.Run(Sub() App.Form.SIP_UnRegistr())
-            App.WaitUntil(Function() _SIPInited, 10)
-            App.WaitUntil(Function() Not _SIPInited, 10)
+            App.WaitLog("Registration failed", 10)
             Assert.False(_SIPLogined)
         Finally
             SIPPort = 111

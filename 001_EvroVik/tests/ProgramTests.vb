@@ -50,7 +50,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub PhoneBookRowsSurviveCloseAndLoad()
+    Public Sub PhoneBookRowsSurviveCloseAndLoadAndGiveSmsAndCalls()
         App.Start(Sub() App.Form.Button16.PerformClick())
         Dim book As Dialog5 = App.Opened(Of Dialog5)()
         App.Run(Sub()
@@ -66,6 +66,10 @@ Public Class ProgramTests
                                                          Select(Function(r) CStr(r.Cells(0).Value & "|" & r.Cells(1).Value & "|" & r.Cells(3).Value)).ToList())
         Assert.Equal({"Иван|79001234567|Вызов", "Office|1999|Вызов"}, rows)
         App.WaitRegistered()
+        App.Start(Sub() App.CellClick(book.DataGridView1, 2, 0))
+        Dim sms As SMSDialog = App.Opened(Of SMSDialog)()
+        Assert.Equal("79001234567", App.Run(Function() sms.NumB.Text))
+        App.Run(Sub() sms.Button2.PerformClick())
         App.Run(Sub() App.CellClick(book.DataGridView1, 3, 1))
         App.WaitLog(" Call failed, Not Found")
         Assert.False(App.Run(Function() book.Visible))

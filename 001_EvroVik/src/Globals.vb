@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Runtime.Remoting.Metadata.W3cXsd2001
 Imports System.Security.Cryptography
 Imports System.Text
 Imports EvroVik.PortSIP
@@ -103,8 +104,8 @@ Public Module Globals
     Private Const CipherMark As String = "EV:"
 
     ''' <summary>
-    ''' AES of the text behind a marker, as upper-case hex: the result is safe in a URL query as
-    ''' it stands.
+    ''' AES of the text behind a marker, as upper-case hex (as SMSDialog.ConvertToUTF16 writes it):
+    ''' the result is safe in a URL query as it stands.
     ''' </summary>
     Public Function EncryptStr(ByVal Text As String) As String
         Using aes As Aes = Aes.Create()
@@ -112,22 +113,19 @@ Public Module Globals
             aes.GenerateIV()
             Dim plain As Byte() = Encoding.UTF8.GetBytes(CipherMark & Text)
             Dim data As Byte() = aes.CreateEncryptor().TransformFinalBlock(plain, 0, plain.Length)
-            Return BitConverter.ToString(aes.IV).Replace("-", "") & BitConverter.ToString(data).Replace("-", "")
+            Return New SoapHexBinary(aes.IV.Concat(data).ToArray()).ToString()
         End Using
     End Function
 
     ''' <summary>The text that EncryptStr was given, or "" for any text that it did not make.</summary>
     Public Function DecryptStr(ByVal Text As String) As String
         Try
-            Dim bytes(Text.Length \ 2 - 1) As Byte
-            For i As Integer = 0 To bytes.Length - 1
-                bytes(i) = Convert.ToByte(Text.Substring(i * 2, 2), 16)
-            Next
+            Dim bytes As Byte() = SoapHexBinary.Parse(Text).Value
             Using aes As Aes = Aes.Create()
                 aes.Key = CipherKey
                 aes.IV = bytes.Take(16).ToArray()
                 Dim plain As String = Encoding.UTF8.GetString(aes.CreateDecryptor().TransformFinalBlock(bytes, 16, bytes.Length - 16))
-                If Text.Length Mod 2 = 0 And plain.StartsWith(CipherMark) Then Return plain.Substring(CipherMark.Length)
+                If plain.StartsWith(CipherMark) Then Return plain.Substring(CipherMark.Length)
             End Using
         Catch ex As Exception
         End Try

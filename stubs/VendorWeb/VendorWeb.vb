@@ -11,6 +11,7 @@ Imports System.IO
 Imports System.Net
 Imports System.Net.Security
 Imports System.Net.Sockets
+Imports System.Runtime.Remoting.Metadata.W3cXsd2001
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
 Imports System.Threading
@@ -121,13 +122,8 @@ Module VendorWeb
                 If f.Length <> 5 OrElse Account(f(0), f(1)) Is Nothing Then Return "ERROR 401"
                 If Not q.ContainsKey("t") Or Not Text.RegularExpressions.Regex.IsMatch(f(3), "^[0-9]{9,16}$") Or (f(4) <> "yes" And f(4) <> "no") Then Return "ERROR 400"
                 Dim message As String = q("t")
-                If f(4) = "yes" Then
-                    Dim bytes(message.Length \ 2 - 1) As Byte
-                    For i As Integer = 0 To bytes.Length - 1
-                        bytes(i) = Convert.ToByte(message.Substring(i * 2, 2), 16)
-                    Next
-                    message = Encoding.BigEndianUnicode.GetString(bytes)
-                End If
+                ' The reverse of the program's SMSDialog.ConvertToUTF16.
+                If f(4) = "yes" Then message = Encoding.BigEndianUnicode.GetString(SoapHexBinary.Parse(message).Value)
                 File.AppendAllText(Path.Combine(DataFolder, "outbox.txt"), DateTime.Now.ToString("s", CultureInfo.InvariantCulture) & vbTab & f(0) & vbTab & f(2) & vbTab & f(3) & vbTab & message & vbLf, Encoding.UTF8)
                 Return "SUCCESS 200"
             Case "4"

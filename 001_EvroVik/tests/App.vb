@@ -143,6 +143,12 @@ Public Class App
             End Sub)
     End Sub
 
+    ''' <summary>Closes a modal dialog and waits until the main window takes input again.</summary>
+    Public Sub Close(ByVal dialog As Form)
+        Run(Sub() dialog.Close())
+        WaitUntil(Function() Run(Function() Form.Enabled))
+    End Sub
+
     ''' <summary>A click on a control, as the mouse gives it.</summary>
     Public Sub Click(ByVal target As Control)
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {EventArgs.Empty})

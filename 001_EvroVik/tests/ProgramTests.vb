@@ -57,8 +57,8 @@ Public Class ProgramTests
                     book.DataGridView1.Rows.Clear()
                     book.DataGridView1.Rows.Add("Иван", "79001234567")
                     book.DataGridView1.Rows.Add("Office", "1999")
-                    book.Close()
                 End Sub)
+        App.Close(book)
         App.Run(Sub() LoadINI())
         App.Start(Sub() App.Form.Button16.PerformClick())
         book = App.Opened(Of Dialog5)()
@@ -70,9 +70,12 @@ Public Class ProgramTests
         Dim sms As SMSDialog = App.Opened(Of SMSDialog)()
         Assert.Equal("79001234567", App.Run(Function() sms.NumB.Text))
         App.Run(Sub() sms.Button2.PerformClick())
+        ' A user's pause: Mono ends the SMS dialog's loop some time after the click, and a phone book
+        ' closed before that stays open.
+        System.Threading.Thread.Sleep(1000)
         App.Run(Sub() App.CellClick(book.DataGridView1, 3, 1))
         App.WaitLog(" Call failed, Not Found")
-        Assert.False(App.Run(Function() book.Visible))
+        App.WaitUntil(Function() Not App.Run(Function() book.Visible))
     End Sub
 
     <Fact>
@@ -86,7 +89,7 @@ Public Class ProgramTests
         App.Start(Sub() App.Form.Button19.PerformClick())
         Dim history As Dialog6 = App.Opened(Of Dialog6)()
         Assert.Equal("Out/A 79001000 00:05", App.Run(Function() String.Join(" ", {0, 1, 3}.Select(Function(c) history.DataGridView1.Item(c, HistCount - 1).Value))))
-        App.Run(Sub() history.Close())
+        App.Close(history)
         Assert.Equal(1000, HistCount)
         App.Start(Sub() App.Form.Button19.PerformClick())
         history = App.Opened(Of Dialog6)()

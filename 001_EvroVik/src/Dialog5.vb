@@ -155,10 +155,11 @@ Public Class Dialog5
     End Sub
 
     Private Sub DataGridView1_CellValueChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellValueChanged
-        If e.RowIndex = -1 Then Exit Sub
+        If e.RowIndex = -1 Or e.ColumnIndex > 1 Then Exit Sub
 
-        ' Restores the button captions after an edit, such as on a row made from the new-record
-        ' line.
+        ' Restores the button captions after an edit of the name or phone, such as on a row made
+        ' from the new-record line. The captions' own changes return above, or each set would
+        ' raise this again while the new row's other cells still read back as Nothing.
         DataGridView1.Item(2, e.RowIndex).Value = "SMS"
         DataGridView1.Item(3, e.RowIndex).Value = "Вызов"
 

@@ -53,10 +53,20 @@ Public Class ProgramTests
     Public Sub PhoneBookRowsSurviveCloseAndLoadAndGiveSmsAndCalls()
         App.Start(Sub() App.Form.Button16.PerformClick())
         Dim book As Dialog5 = App.Opened(Of Dialog5)()
+        ' Each entry is typed into the new-record row's cells, as a user types it.
         App.Run(Sub()
-                    book.DataGridView1.Rows.Clear()
-                    book.DataGridView1.Rows.Add("Иван", "79001234567")
-                    book.DataGridView1.Rows.Add("Office", "1999")
+                    Dim grid As DataGridView = book.DataGridView1
+                    grid.Rows.Clear()
+                    For Each entry As String() In {({"Иван", "79001234567"}), ({"Office", "1999"})}
+                        Dim row As Integer = grid.NewRowIndex
+                        For column As Integer = 0 To 1
+                            grid.CurrentCell = grid.Item(column, row)
+                            grid.BeginEdit(True)
+                            grid.EditingControl.Text = entry(column)
+                            grid.NotifyCurrentCellDirty(True)
+                            grid.EndEdit()
+                        Next
+                    Next
                 End Sub)
         App.Close(book)
         App.Run(Sub() LoadINI())

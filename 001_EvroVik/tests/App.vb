@@ -118,18 +118,24 @@ Public Class App
         End Try
     End Sub
 
-    ''' <summary>The text of the next message box, which is then answered with the given result.</summary>
+    ''' <summary>
+    ''' The text of the next message box, which is then answered with the given result, once the window
+    ''' manager has activated it as a user sees it. Mono ignores a Close of the window under the box
+    ''' while it still holds the box as the active form.
+    ''' </summary>
     Public Function CloseMessageBox(Optional ByVal result As DialogResult = DialogResult.OK) As String
         Dim box As Form = Nothing
         WaitUntil(Function()
-                      box = Run(Function() Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm" And f.Visible))
+                      box = Run(Function() Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm" And f.Visible And Form.ActiveForm Is f))
                       Return box IsNot Nothing
                   End Function)
-        Return Run(Function()
-                       Dim text As String = CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
-                       box.DialogResult = result
-                       Return text
-                   End Function)
+        Dim text As String = Run(Function()
+                                     Dim shown As String = CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
+                                     box.DialogResult = result
+                                     Return shown
+                                 End Function)
+        WaitUntil(Function() Run(Function() Form.ActiveForm IsNot box))
+        Return text
     End Function
 
     ''' <summary>Closes what an earlier test may have left open over the main window, and empties the log and the number.</summary>

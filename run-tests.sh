@@ -16,5 +16,5 @@ export MONO_IOMAP=all
 if [ -n "${DISPLAY:-}" ]; then
     dotnet test --no-build "$root/001_EvroVik/tests/EvroVik.Tests.vbproj"
 else
-    xvfb-run -a -s "-screen 0 1024x768x24" sh -c 'openbox & exec "$@"' - dotnet test --no-build "$root/001_EvroVik/tests/EvroVik.Tests.vbproj"
+    xvfb-run -a -s "-screen 0 1024x768x24" sh -c 'openbox & trayer & exec "$@"' - dotnet test --no-build "$root/001_EvroVik/tests/EvroVik.Tests.vbproj"
 fi

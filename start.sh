@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # Starts the program with every stand-in it needs: the SIP server and the web stand-in of the
 # vendor and the SMS provider (each only when not running yet, and stopped again when the
-# program ends), under Xvfb when there is no display.
+# program ends), under Xvfb (with openbox and a tray) when there is no display.
 #   ./start.sh            the program in its build folder, with the settings file there
 #   ./start.sh FOLDER     a copy of the program in FOLDER, with HOME and TMPDIR in FOLDER: a second
 #                         copy can run beside the first (Mono's single-instance pipe is in TMPDIR)
@@ -36,5 +36,5 @@ export MONO_IOMAP=all
 if [ -n "${DISPLAY:-}" ]; then
     mono EvroVik.exe
 else
-    xvfb-run -a -s "-screen 0 1024x768x24" sh -c 'openbox & exec "$@"' - mono EvroVik.exe
+    xvfb-run -a -s "-screen 0 1024x768x24" sh -c 'openbox & trayer & exec "$@"' - mono EvroVik.exe
 fi

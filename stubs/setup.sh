@@ -1,11 +1,12 @@
 #!/usr/bin/env bash
 # The host's setup for the program, its tests and its stand-ins (run as root): Debian's packages
-# (openbox: a window manager under Xvfb, so that a window can be minimized; xdotool for the tests),
-# the Run key that Dialog1 opens (Mono keeps HKLM under /etc/mono/registry), the names the code
-# calls mapped to 127.0.0.1, and a certificate for sms.voip-provider.example that Mono trusts.
+# (openbox: a window manager under Xvfb, so that a window can be minimized; trayer: a tray beside
+# it, where the tray icon docks; xdotool for the tests), the Run key that Dialog1 opens (Mono keeps
+# HKLM under /etc/mono/registry), the names the code calls mapped to 127.0.0.1, and a certificate
+# for sms.voip-provider.example that Mono trusts.
 set -eu
 need=""
-for p in mono-complete xvfb xauth openbox xdotool kamailio gcc openssl ca-certificates iproute2; do
+for p in mono-complete xvfb xauth openbox trayer xdotool kamailio gcc openssl ca-certificates iproute2; do
     dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then

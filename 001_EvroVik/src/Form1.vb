@@ -1411,6 +1411,8 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        ' Mono raises Load again for each new window that ShowInTaskbar makes; Timer2 runs once it has run.
+        If Timer2.Enabled Then Exit Sub
         LoadINI()
         LinkLabel1.Text = "http://softphone-vendor.example"
         Me.Text = "SIP-System"
@@ -2012,7 +2014,8 @@ Public Class Form1
             Me.Left = 10
         End If
 
-        If Me.WindowState = FormWindowState.Normal Then
+        ' Mono reads the state of a hidden window as Normal.
+        If Me.Visible And Me.WindowState = FormWindowState.Normal Then
             Me.Hide()
             Me.ShowInTaskbar = False
             Me.WindowState = FormWindowState.Minimized
@@ -2021,6 +2024,10 @@ Public Class Form1
             Me.ShowInTaskbar = True
             Me.WindowState = FormWindowState.Normal
             If SetTOP = True Then SetFormPosition(CType(Me.Handle, Long), True)
+            ' Each change of ShowInTaskbar makes a new window. Under Mono it stays minimized, with the
+            ' skin stacked over the other controls: Activate brings it up, OnVisibleChanged restacks them.
+            Me.Activate()
+            Me.OnVisibleChanged(EventArgs.Empty)
         End If
 
     End Sub

@@ -158,7 +158,20 @@ Public Class ProgramTests
             Assert.False(App.Run(Function() App.Form.Visible))
             App.WaitUntil(Function() App.Run(Function() App.Form.WindowState) = FormWindowState.Minimized)
             App.Run(Sub() trayClick.Invoke(App.Form.NotifyIcon1, {EventArgs.Empty}))
-            App.WaitUntil(Function() App.Run(Function() App.Form.Visible And App.Form.WindowState = FormWindowState.Normal))
+            ' Timer2 hides a window that is still minimized: after it has run, the window is on screen,
+            ' its keypad, not the skin, takes the mouse, and the program has not started over.
+            System.Threading.Thread.Sleep(1500)
+            Assert.True(App.Run(Function() App.Form.Visible And App.Form.WindowState = FormWindowState.Normal))
+            Assert.NotEqual("", XDoTool("search --onlyvisible --name ^SIP-System$"))
+            Dim keypad As Point = App.Run(Function() App.Form.Button5.PointToScreen(New Point(20, 10)))
+            XDoTool("mousemove " & keypad.X & " " & keypad.Y & " click 1")
+            App.WaitUntil(Function() App.Run(Function() App.Form.TextBoxPhoneNumber.Text) = "5")
+            Assert.DoesNotContain("Registration...", App.Log())
+            ' The skin's minimize button sends it to the tray too, and the icon brings it back.
+            App.Run(Sub() App.Click(App.Form.UserControl11.Controls.Find("PictureBox6", True).First()))
+            App.WaitUntil(Function() Not App.Run(Function() App.Form.Visible))
+            App.Run(Sub() trayClick.Invoke(App.Form.NotifyIcon1, {EventArgs.Empty}))
+            App.WaitUntil(Function() XDoTool("search --onlyvisible --name ^SIP-System$") <> "")
             App.Start(Sub() App.Form.Button15.PerformClick())
             account = App.Opened(Of Dialog1)()
             boxes = App.Run(Function() {account.CheckBox2, account.CheckBox3, account.CheckBox4, account.CheckBox5, account.CheckBox6, account.CheckBox7, account.CheckBox8, account.CheckBox9})

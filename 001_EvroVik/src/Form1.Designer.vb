@@ -7,6 +7,9 @@ Partial Class Form1
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
+            ' Mono's NotifyIcon(IContainer) leaves the icon out of components; left to its finalizer,
+            ' the icon hangs or crashes the program's end.
+            NotifyIcon1.Dispose()
         End If
         MyBase.Dispose(disposing)
     End Sub

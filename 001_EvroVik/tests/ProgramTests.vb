@@ -225,8 +225,8 @@ Public Class ProgramTests
 
     ''' <summary>
     ''' A second copy of the program, in its own folder, started as a user starts it: it opens where
-    ''' it was left, is dragged by its title with the mouse and closed with the skin's close button,
-    ''' which saves where it stands and the numbers dialed.
+    ''' it was left, with its tray icon, is dragged by its title with the mouse and closed with the
+    ''' skin's close button, which saves where it stands and the numbers dialed and ends the program.
     ''' </summary>
     <Fact>
     Public Sub SkinCloseSavesTheStateThatTheNextStartRestores()
@@ -236,7 +236,7 @@ Public Class ProgramTests
         For Each file As String In Directory.GetFiles(bin).Where(Function(f) Not Path.GetFileName(f).StartsWith("EvroVik.Tests")).Concat(Directory.GetFiles(Path.Combine(bin, "sound")))
             IO.File.Copy(file, file.Replace(bin, folder & "/"))
         Next
-        IO.File.WriteAllText(Path.Combine(folder, "EvroVik.ini"), "[SYSTEM]" & vbLf & "SIP=1002" & vbLf & "Password=" & EncryptStr("pass1002") & vbLf & "Left=300" & vbLf & "Top=200" & vbLf & "Phone0=555" & vbLf)
+        IO.File.WriteAllText(Path.Combine(folder, "EvroVik.ini"), "[SYSTEM]" & vbLf & "SIP=1002" & vbLf & "Password=" & EncryptStr("pass1002") & vbLf & "Left=300" & vbLf & "Top=200" & vbLf & "Phone0=555" & vbLf & "SysTray=True" & vbLf)
         Dim start As New ProcessStartInfo("mono", "EvroVik.exe") With {.UseShellExecute = False, .WorkingDirectory = folder}
         start.EnvironmentVariables("HOME") = folder
         start.EnvironmentVariables("TMPDIR") = folder
@@ -252,6 +252,7 @@ Public Class ProgramTests
                 App.WaitUntil(Function() XDoTool("getwindowgeometry " & window).Contains("Position: 350,240 "))
                 XDoTool("mousemove 617 261 click 1")
                 Assert.True(copy.WaitForExit(15000))
+                Assert.Equal(0, copy.ExitCode)
             Finally
                 If Not copy.HasExited Then copy.Kill()
             End Try

@@ -4,7 +4,7 @@
 #include <string.h>
 #include <unistd.h>
 
-long sndPlaySoundA(const char *name, long flags)
+int sndPlaySoundA(const char *name, unsigned int flags)
 {
     char path[4096];
     char *p;

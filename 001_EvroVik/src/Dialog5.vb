@@ -32,14 +32,18 @@ Public Class Dialog5
             DeleteKey(App, Key)
         Next I
 
-        ' Keys are renumbered from 0 in grid order, so a deleted row leaves no gap.
+        ' Keys are renumbered from 0 in grid order, so a deleted row leaves no gap. A row whose name
+        ' and phone are both blank is left out, as load would stop at it.
+        I = 0
         For const_I = 0 To DataGridView1.Rows.Count - 1
+            If Trim(DataGridView1.Item(0, const_I).Value & "") = "" And Trim(DataGridView1.Item(1, const_I).Value & "") = "" Then Continue For
             App = ("PHONEBOOK")
-            Key = ("Name" & const_I)
+            Key = ("Name" & I)
             SetKeyString(App, Key, DataGridView1.Item(0, const_I).Value)
             App = ("PHONEBOOK")
-            Key = ("Phone" & const_I)
+            Key = ("Phone" & I)
             SetKeyString(App, Key, DataGridView1.Item(1, const_I).Value)
+            I += 1
         Next const_I
 
     End Sub
@@ -114,13 +118,16 @@ Public Class Dialog5
             DeleteKey(App, Key)
         Next I
 
+        I = 0
         For SelIndex = 0 To DataGridView1.Rows.Count - 1
+            If Trim(DataGridView1.Item(0, SelIndex).Value & "") = "" And Trim(DataGridView1.Item(1, SelIndex).Value & "") = "" Then Continue For
             App = ("PHONEBOOK")
-            Key = ("Name" & SelIndex)
+            Key = ("Name" & I)
             SetKeyString(App, Key, DataGridView1.Item(0, SelIndex).Value)
             App = ("PHONEBOOK")
-            Key = ("Phone" & SelIndex)
+            Key = ("Phone" & I)
             SetKeyString(App, Key, DataGridView1.Item(1, SelIndex).Value)
+            I += 1
         Next SelIndex
 
         Me.Close()

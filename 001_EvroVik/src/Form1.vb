@@ -6,7 +6,7 @@ Public Class Form1
     <DllImport("user32.dll", EntryPoint:="SetWindowPos", CharSet:=CharSet.Auto)> _
     Public Shared Function SetWindowPos(ByVal hWnd As IntPtr, ByVal hWndInsertAfter As IntPtr, ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal uFlags As Integer) As Boolean
     End Function
-    Private Declare Function sndPlaySound Lib "winmm.dll" Alias "sndPlaySoundA" (ByVal lpszSoundName As String, ByVal uFlags As Long) As Long
+    Private Declare Function sndPlaySound Lib "winmm.dll" Alias "sndPlaySoundA" (ByVal lpszSoundName As String, ByVal uFlags As Integer) As Integer
 
     Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button13.Click
         If TextBoxPhoneNumber.Text.Length = 1 Then
@@ -18,7 +18,7 @@ Public Class Form1
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "1"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "1"c)
         End If
         sndPlaySound("sound\1.wav", 1)
@@ -26,7 +26,7 @@ Public Class Form1
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "2"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "2"c)
         End If
         sndPlaySound("sound\2.wav", 1)
@@ -34,7 +34,7 @@ Public Class Form1
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "3"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "3"c)
         End If
         sndPlaySound("sound\3.wav", 1)
@@ -42,7 +42,7 @@ Public Class Form1
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "4"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "4"c)
         End If
         sndPlaySound("sound\4.wav", 1)
@@ -50,7 +50,7 @@ Public Class Form1
 
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "5"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "5"c)
         End If
         sndPlaySound("sound\5.wav", 1)
@@ -58,7 +58,7 @@ Public Class Form1
 
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "6"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "6"c)
         End If
         sndPlaySound("sound\6.wav", 1)
@@ -66,7 +66,7 @@ Public Class Form1
 
     Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button7.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "7"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "7"c)
         End If
         sndPlaySound("sound\7.wav", 1)
@@ -74,7 +74,7 @@ Public Class Form1
 
     Private Sub Button8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button8.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "8"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "8"c)
         End If
         sndPlaySound("sound\8.wav", 1)
@@ -82,7 +82,7 @@ Public Class Form1
 
     Private Sub Button9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button9.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "9"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "9"c)
         End If
         sndPlaySound("sound\9.wav", 1)
@@ -90,7 +90,7 @@ Public Class Form1
 
     Private Sub Button10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button10.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "*"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "*"c)
         End If
         sndPlaySound("sound\x.wav", 1)
@@ -98,7 +98,7 @@ Public Class Form1
 
     Private Sub Button11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button11.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "0"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "0"c)
         End If
         sndPlaySound("sound\0.wav", 1)
@@ -106,7 +106,7 @@ Public Class Form1
 
     Private Sub Button12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button12.Click
         TextBoxPhoneNumber.Text = TextBoxPhoneNumber.Text + "#"
-        If (_SIPInited And _CallSessions(_CurrentlyLine).GetSessionState()) Then
+        If (_SIPInited AndAlso _CallSessions(_CurrentlyLine).GetSessionState()) Then
             _core.sendDtmf(_CallSessions(_CurrentlyLine).GetSessionId(), "#"c)
         End If
         sndPlaySound("sound\#.wav", 1)
@@ -173,7 +173,8 @@ Public Class Form1
         ListBoxSIPLog.Invoke(DirectCast(Function() Me.ListBoxSIPLog.SelectedIndex = Me.ListBoxSIPLog.Items.Count - 1, MethodInvoker))
         ListBoxSIPLog.Invoke(DirectCast(Function() Me.ListBoxSIPLog.SelectedIndex = -1, MethodInvoker))
         _SIPLogined = False
-        SIP_UnRegister1()
+        ' Timer2 releases the engine, not its own callback.
+        flag = 1
         Return 0
     End Function
 
@@ -1442,7 +1443,7 @@ Public Class Form1
         seq = "SYSTEM"
         Sn = "Left"
         Left = Val(GetKeyStr(seq, Sn))
-        If (Screen.PrimaryScreen.Bounds.Width > Left + 100) And (Screen.PrimaryScreen.Bounds.Height > Top + 100) Then
+        If (Screen.PrimaryScreen.Bounds.Width > Left + 100) And (Screen.PrimaryScreen.Bounds.Height > Top + 100) And (Left >= 0) And (Top >= 0) Then
             Me.Top = Top
             Me.Left = Left
         End If
@@ -1900,18 +1901,18 @@ Public Class Form1
         If _CallSessions(1).GetSessionState() And _CallSessions(1).GetAnsverState = False Then
             Dim sSound As String
             sSound = "sound\ringing.wav"
-            sndPlaySound(sSound, 0)
+            sndPlaySound(sSound, 1)
         ElseIf _CallSessions(_CurrentlyLine).GetRecvCallState() And _CallSessions(1).GetAnsverState = False Then
             Dim sSound As String
             sSound = "sound\ringin.wav"
-            sndPlaySound(sSound, 0)
+            sndPlaySound(sSound, 1)
         Else
             If UseUpdate Then
                 UseUpdate = False
                 Try
                     Dim wc As New System.Net.WebClient
                     Dim p5 As String
-                    p5 = wc.DownloadString("http://cp.softphone-vendor.example/sphone.aspx?p=5&l=" & EncryptStr(663 & "=" & "2.04"))
+                    p5 = wc.DownloadString("https://cp.softphone-vendor.example/sphone.aspx?p=5&l=" & EncryptStr(663 & "=" & "2.04"))
                     If p5 <> "NO_UPDATE" Then
                         If MsgBox("Доступна новая версия" & vbNewLine & "загрузить ее сейчас?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                             If p5.StartsWith("http://", StringComparison.OrdinalIgnoreCase) Or p5.StartsWith("https://", StringComparison.OrdinalIgnoreCase) Then

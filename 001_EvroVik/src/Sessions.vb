@@ -19,8 +19,9 @@ Public Class Sessions
         Else
             ' Live duration as mm:ss from the TimeSpan's Minutes and Seconds parts. For example,
             ' 125 seconds gives "02:05". Minutes is only the 0-59 part, so whole hours do not
-            ' appear.
-            Return IIf(DateAndTime.Now.Subtract(StartCollTime).Minutes > 9, DateAndTime.Now.Subtract(StartCollTime).Minutes, "0" & DateAndTime.Now.Subtract(StartCollTime).Minutes) & ":" & IIf(DateAndTime.Now.Subtract(StartCollTime).Seconds > 9, DateAndTime.Now.Subtract(StartCollTime).Seconds, "0" & DateAndTime.Now.Subtract(StartCollTime).Seconds)
+            ' appear. Both parts come from one reading of the clock.
+            Dim span As TimeSpan = DateAndTime.Now.Subtract(StartCollTime)
+            Return IIf(span.Minutes > 9, span.Minutes, "0" & span.Minutes) & ":" & IIf(span.Seconds > 9, span.Seconds, "0" & span.Seconds)
         End If
     End Function
     Public Sub SetSessionId(ByVal sessionId As Long)
@@ -54,7 +55,8 @@ Public Class Sessions
         If AnsverState = True Then
             StartCollTime = DateTime.Now
         Else
-            CollTime = IIf(DateAndTime.Now.Subtract(StartCollTime).Minutes > 9, DateAndTime.Now.Subtract(StartCollTime).Minutes, "0" & DateAndTime.Now.Subtract(StartCollTime).Minutes) & ":" & IIf(DateAndTime.Now.Subtract(StartCollTime).Seconds > 9, DateAndTime.Now.Subtract(StartCollTime).Seconds, "0" & DateAndTime.Now.Subtract(StartCollTime).Seconds)
+            Dim span As TimeSpan = DateAndTime.Now.Subtract(StartCollTime)
+            CollTime = IIf(span.Minutes > 9, span.Minutes, "0" & span.Minutes) & ":" & IIf(span.Seconds > 9, span.Seconds, "0" & span.Seconds)
         End If
     End Sub
     Public Function GetAnsverState() As Boolean

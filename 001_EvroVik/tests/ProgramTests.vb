@@ -1,5 +1,6 @@
 Imports System.Drawing
 Imports System.IO
+Imports System.Text.RegularExpressions
 
 ''' <summary>Start, account dialog, keypad, settings file, phone book and history.</summary>
 <Collection("App")>
@@ -53,20 +54,25 @@ Public Class ProgramTests
     Public Sub PhoneBookRowsSurviveCloseAndLoadAndGiveSmsAndCalls()
         App.Start(Sub() App.Form.Button16.PerformClick())
         Dim book As Dialog5 = App.Opened(Of Dialog5)()
-        ' Each entry is typed into the new-record row's cells, as a user types it.
+        ' Each entry is typed into the new-record row's cells, as a user types it; then the middle
+        ' entry's name and phone are emptied.
         App.Run(Sub()
                     Dim grid As DataGridView = book.DataGridView1
+                    Dim type As Action(Of Integer, Integer, String) = Sub(row, column, text)
+                                                                          grid.CurrentCell = grid.Item(column, row)
+                                                                          grid.BeginEdit(True)
+                                                                          grid.EditingControl.Text = text
+                                                                          grid.NotifyCurrentCellDirty(True)
+                                                                          grid.EndEdit()
+                                                                      End Sub
                     grid.Rows.Clear()
-                    For Each entry As String() In {({"Иван", "79001234567"}), ({"Office", "1999"})}
+                    For Each entry As String() In {({"Иван", "79001234567"}), ({"Old", "5550"}), ({"Office", "1999"})}
                         Dim row As Integer = grid.NewRowIndex
-                        For column As Integer = 0 To 1
-                            grid.CurrentCell = grid.Item(column, row)
-                            grid.BeginEdit(True)
-                            grid.EditingControl.Text = entry(column)
-                            grid.NotifyCurrentCellDirty(True)
-                            grid.EndEdit()
-                        Next
+                        type(row, 0, entry(0))
+                        type(row, 1, entry(1))
                     Next
+                    type(1, 0, "")
+                    type(1, 1, "")
                 End Sub)
         App.Close(book)
         App.Run(Sub() LoadINI())
@@ -196,7 +202,9 @@ Public Class ProgramTests
                     App.Form.TrackBarSpeaker.Value = 1234
                     App.Form.TrackBarMicrophone.Value = 4321
                 End Sub)
-        Assert.Equal({1234, 4321}, {_deviceManager.getAudioOutputVolume(SpeakersID), _deviceManager.getAudioInputVolume(MicrophonesID)})
+        ' A further DeviceManager shares the live devices and leaves them working.
+        Dim another As New DeviceManager()
+        Assert.Equal({1234, 4321}, {_deviceManager.getAudioOutputVolume(SpeakersID), another.getAudioInputVolume(MicrophonesID)})
         Assert.Equal({"1234", "4321"}, App.Run(Function() {GetKeyStr("SYSTEM", "Speaker"), GetKeyStr("SYSTEM", "Microphone")}))
         App.Run(Sub() App.Form.Button17.PerformClick())
         Assert.False(App.Run(Function() App.Form.TrackBarMicrophone.Enabled))
@@ -231,21 +239,11 @@ Public Class ProgramTests
     <Fact>
     Public Sub SkinCloseSavesTheStateThatTheNextStartRestores()
         Dim folder As String = Path.Combine(App.Folder, "copy")
-        Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
-        Directory.CreateDirectory(Path.Combine(folder, "sound"))
-        For Each file As String In Directory.GetFiles(bin).Where(Function(f) Not Path.GetFileName(f).StartsWith("EvroVik.Tests")).Concat(Directory.GetFiles(Path.Combine(bin, "sound")))
-            IO.File.Copy(file, file.Replace(bin, folder & "/"))
-        Next
-        IO.File.WriteAllText(Path.Combine(folder, "EvroVik.ini"), "[SYSTEM]" & vbLf & "SIP=1002" & vbLf & "Password=" & EncryptStr("pass1002") & vbLf & "Left=300" & vbLf & "Top=200" & vbLf & "Phone0=555" & vbLf & "SysTray=True" & vbLf)
-        Dim start As New ProcessStartInfo("mono", "EvroVik.exe") With {.UseShellExecute = False, .WorkingDirectory = folder}
-        start.EnvironmentVariables("HOME") = folder
-        start.EnvironmentVariables("TMPDIR") = folder
-        Using copy As Process = Process.Start(start)
+        Using copy As Process = StartCopy(folder, "SIP=1002" & vbLf & "Password=" & EncryptStr("pass1002") & vbLf & "Left=300" & vbLf & "Top=200" & vbLf & "Phone0=555" & vbLf & "SysTray=True" & vbLf)
             Try
                 Dim window As String = ""
                 App.WaitUntil(Function()
-                                  window = XDoTool("search --onlyvisible --name ^SIP-System$").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).
-                                           FirstOrDefault(Function(w) XDoTool("getwindowgeometry " & w).Contains("Position: 300,200 "))
+                                  window = Windows().FirstOrDefault(Function(w) XDoTool("getwindowgeometry " & w).Contains("Position: 300,200 "))
                                   Return window IsNot Nothing
                               End Function, 30)
                 XDoTool("mousemove 450 220 mousedown 1 mousemove 500 260 mouseup 1")
@@ -262,6 +260,49 @@ Public Class ProgramTests
         Assert.Contains("Top=240" & Environment.NewLine, ini)
         Assert.Contains("Phone0=555" & Environment.NewLine, ini)
     End Sub
+
+    ''' <summary>
+    ''' A position saved while the window was minimized (far off the screen, as Windows keeps it) is
+    ''' not restored: the copy opens on the screen.
+    ''' </summary>
+    <Fact>
+    Public Sub StartKeepsTheWindowOnTheScreenAfterAnOffScreenSave()
+        Dim others As String() = Windows()
+        Using copy As Process = StartCopy(Path.Combine(App.Folder, "minimized"), "Left=-32000" & vbLf & "Top=-32000" & vbLf)
+            Try
+                Dim window As String = Nothing
+                App.WaitUntil(Function()
+                                  window = Windows().Except(others).FirstOrDefault()
+                                  Return window IsNot Nothing
+                              End Function, 30)
+                System.Threading.Thread.Sleep(1000)
+                Dim position As Match = Regex.Match(XDoTool("getwindowgeometry " & window), "Position: (-?\d+),(-?\d+) ")
+                Assert.True(CInt(position.Groups(1).Value) >= 0 And CInt(position.Groups(2).Value) >= 0, position.Value)
+            Finally
+                copy.Kill()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>Starts a copy of the program in the folder with the given settings, as a user starts it.</summary>
+    Private Shared Function StartCopy(ByVal folder As String, ByVal settings As String) As Process
+        Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
+        Directory.CreateDirectory(Path.Combine(folder, "sound"))
+        For Each file As String In Directory.GetFiles(bin).Where(Function(f) Not Path.GetFileName(f).StartsWith("EvroVik.Tests")).Concat(Directory.GetFiles(Path.Combine(bin, "sound")))
+            IO.File.Copy(file, file.Replace(bin, folder & "/"))
+        Next
+        IO.File.WriteAllText(Path.Combine(folder, "EvroVik.ini"), "[SYSTEM]" & vbLf & settings)
+        Dim start As New ProcessStartInfo("mono", "EvroVik.exe") With {.UseShellExecute = False, .WorkingDirectory = folder}
+        start.EnvironmentVariables("HOME") = folder
+        start.EnvironmentVariables("TMPDIR") = folder
+        Return Process.Start(start)
+    End Function
+
+    ''' <summary>The program's main windows on the screen.</summary>
+    Private Shared Function Windows() As String()
+        Return XDoTool("search --onlyvisible --name ^SIP-System$").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).
+               Where(Function(w) XDoTool("getwindowgeometry " & w).Contains("Geometry: 301x479")).ToArray()
+    End Function
 
     Private Shared Function XDoTool(ByVal arguments As String) As String
         Using tool As Process = Process.Start(New ProcessStartInfo("xdotool", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})

@@ -1,4 +1,6 @@
 Imports System.IO
+Imports System.Net
+Imports System.Net.Security
 
 ''' <summary>The vendor's and the SMS provider's services: balance, SMS, new account, update check.</summary>
 <Collection("App")>
@@ -104,11 +106,19 @@ Public Class WebTests
     Public Sub UpdateCheckAsksOnlyWhenANewerVersionIsKnown()
         UseUpdate = True
         App.WaitUntil(Function() Not UseUpdate)
+        ' The answer, and so the address the program would open, comes from the vendor's verified server.
+        Dim verified As New List(Of String)
+        ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors)
+                                                                      verified.Add(CType(sender, HttpWebRequest).Address.Host)
+                                                                      Return errors = SslPolicyErrors.None
+                                                                  End Function
         Try
             App.StartWeb("2.05")
             UseUpdate = True
             Assert.Equal("Доступна новая версия" & vbNewLine & "загрузить ее сейчас?", App.CloseMessageBox(DialogResult.No))
+            Assert.Contains("cp.softphone-vendor.example", verified)
         Finally
+            ServicePointManager.ServerCertificateValidationCallback = Nothing
             App.StartWeb("2.04")
         End Try
     End Sub

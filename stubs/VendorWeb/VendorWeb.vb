@@ -30,7 +30,7 @@ Module VendorWeb
         Next
         Directory.CreateDirectory(DataFolder)
         If Not File.Exists(AccountsFile) Then File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "accounts.txt"), AccountsFile)
-        Certificate = New X509Certificate2("/usr/local/share/evrovik/sms.voip-provider.example.pfx", "")
+        Certificate = New X509Certificate2("/usr/local/share/evrovik/web.pfx", "")
         Dim listeners As TcpListener() = {New TcpListener(IPAddress.Loopback, http), New TcpListener(IPAddress.Loopback, https)}
         For Each l As TcpListener In listeners
             l.Start()

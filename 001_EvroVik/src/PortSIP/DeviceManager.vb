@@ -13,9 +13,8 @@ Namespace PortSIP
         Private Shared _deviceManagerHandle As IntPtr
 
         Public Sub New()
-            ' Because the handle is Shared, constructing any instance sets it back to Zero for all
-            ' instances without calling Device_unInitialize.
-            _deviceManagerHandle = IntPtr.Zero
+            ' The handle is Shared, so a new instance uses the live handle of the earlier ones; only
+            ' unInitialize releases and clears it.
         End Sub
 
         Public Function initialize() As Boolean

@@ -5,7 +5,7 @@
 set -eu
 root=$(cd "$(dirname "$0")" && pwd)
 bash "$root/stubs/setup.sh"
-dotnet build "$root/001_EvroVik/tests/EvroVik.Tests.vbproj"
+dotnet build "$root/EvroVik/tests/EvroVik.Tests.vbproj"
 if ! ss -lun | grep -q '127.0.0.1:5060 '; then
     kamailio -f "$root/stubs/kamailio.cfg" -DD -E >"${TMPDIR:-/tmp}/evrovik-kamailio.log" 2>&1 &
     kam=$!
@@ -14,7 +14,7 @@ if ! ss -lun | grep -q '127.0.0.1:5060 '; then
 fi
 export MONO_IOMAP=all
 if [ -n "${DISPLAY:-}" ]; then
-    dotnet test --no-build "$root/001_EvroVik/tests/EvroVik.Tests.vbproj"
+    dotnet test --no-build "$root/EvroVik/tests/EvroVik.Tests.vbproj"
 else
-    xvfb-run -a -s "-screen 0 1024x768x24" sh -c 'openbox & trayer & exec "$@"' - dotnet test --no-build "$root/001_EvroVik/tests/EvroVik.Tests.vbproj"
+    xvfb-run -a -s "-screen 0 1024x768x24" sh -c 'openbox & trayer & exec "$@"' - dotnet test --no-build "$root/EvroVik/tests/EvroVik.Tests.vbproj"
 fi

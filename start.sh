@@ -10,7 +10,7 @@ set -eu
 root=$(cd "$(dirname "$0")" && pwd)
 bash "$root/stubs/setup.sh" >/dev/null
 dotnet build "$root/stubs/VendorWeb/VendorWeb.vbproj" >/dev/null
-app="$root/001_EvroVik/src/bin/Debug/net48"
+app="$root/EvroVik/src/bin/Debug/net48"
 if [ $# -gt 0 ]; then
     mkdir -p "$1/home" "$1/tmp"
     for f in "$app"/*; do

@@ -49,8 +49,8 @@ Partial Class Form1
         Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
         Me.Label1 = New System.Windows.Forms.Label()
         Me.NotifyIcon1 = New System.Windows.Forms.NotifyIcon(Me.components)
-        Me.CollTime = New System.Windows.Forms.Label()
-        Me.UserControl11 = New Skinner.FormSkin()
+        Me.CallTime = New System.Windows.Forms.Label()
+        Me.FormSkin1 = New Skinner.FormSkin()
         Me.Timer2 = New System.Windows.Forms.Timer(Me.components)
         Me.Button19 = New System.Windows.Forms.Button()
         Me.Button18 = New System.Windows.Forms.Button()
@@ -309,25 +309,25 @@ Partial Class Form1
         Me.NotifyIcon1.Text = "NotifyIcon1"
         Me.NotifyIcon1.Visible = True
         '
-        'CollTime
+        'CallTime
         '
-        Me.CollTime.BackColor = System.Drawing.Color.FromArgb(CType(CType(211, Byte), Integer), CType(CType(222, Byte), Integer), CType(CType(229, Byte), Integer))
-        Me.CollTime.Location = New System.Drawing.Point(125, 45)
-        Me.CollTime.Name = "CollTime"
-        Me.CollTime.RightToLeft = System.Windows.Forms.RightToLeft.Yes
-        Me.CollTime.Size = New System.Drawing.Size(40, 13)
-        Me.CollTime.TabIndex = 31
-        Me.CollTime.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        Me.CallTime.BackColor = System.Drawing.Color.FromArgb(CType(CType(211, Byte), Integer), CType(CType(222, Byte), Integer), CType(CType(229, Byte), Integer))
+        Me.CallTime.Location = New System.Drawing.Point(125, 45)
+        Me.CallTime.Name = "CallTime"
+        Me.CallTime.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.CallTime.Size = New System.Drawing.Size(40, 13)
+        Me.CallTime.TabIndex = 31
+        Me.CallTime.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
-        'UserControl11
+        'FormSkin1
         '
-        Me.UserControl11.BackColor = System.Drawing.Color.FromArgb(CType(CType(121, Byte), Integer), CType(CType(121, Byte), Integer), CType(CType(121, Byte), Integer))
-        Me.UserControl11.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.UserControl11.ForeColor = System.Drawing.Color.Black
-        Me.UserControl11.Location = New System.Drawing.Point(0, 0)
-        Me.UserControl11.Name = "UserControl11"
-        Me.UserControl11.Size = New System.Drawing.Size(258, 445)
-        Me.UserControl11.TabIndex = 0
+        Me.FormSkin1.BackColor = System.Drawing.Color.FromArgb(CType(CType(121, Byte), Integer), CType(CType(121, Byte), Integer), CType(CType(121, Byte), Integer))
+        Me.FormSkin1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.FormSkin1.ForeColor = System.Drawing.Color.Black
+        Me.FormSkin1.Location = New System.Drawing.Point(0, 0)
+        Me.FormSkin1.Name = "FormSkin1"
+        Me.FormSkin1.Size = New System.Drawing.Size(258, 445)
+        Me.FormSkin1.TabIndex = 0
         '
         'Timer2
         '
@@ -419,7 +419,7 @@ Partial Class Form1
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(258, 445)
         Me.Controls.Add(Me.Button19)
-        Me.Controls.Add(Me.CollTime)
+        Me.Controls.Add(Me.CallTime)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.Button18)
         Me.Controls.Add(Me.Balance)
@@ -450,7 +450,7 @@ Partial Class Form1
         Me.Controls.Add(Me.Button3)
         Me.Controls.Add(Me.Button2)
         Me.Controls.Add(Me.Button1)
-        Me.Controls.Add(Me.UserControl11)
+        Me.Controls.Add(Me.FormSkin1)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Name = "Form1"
@@ -496,8 +496,8 @@ Partial Class Form1
     Friend WithEvents Button18 As System.Windows.Forms.Button
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents NotifyIcon1 As System.Windows.Forms.NotifyIcon
-    Friend WithEvents CollTime As System.Windows.Forms.Label
-    Friend WithEvents UserControl11 As Skinner.FormSkin
+    Friend WithEvents CallTime As System.Windows.Forms.Label
+    Friend WithEvents FormSkin1 As Skinner.FormSkin
     Friend WithEvents Timer2 As System.Windows.Forms.Timer
     Friend WithEvents Button19 As System.Windows.Forms.Button
 

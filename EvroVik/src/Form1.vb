@@ -383,7 +383,7 @@ Public Class Form1
         End If
 
         _CallSessions(lSessionIdx).SetSessionState(True)
-        _CallSessions(lSessionIdx).SetAnsverState(True)
+        _CallSessions(lSessionIdx).SetAnswerState(True)
 
         strBuffer = ""
         strBuffer = strBuffer & " Call established"
@@ -422,10 +422,10 @@ Public Class Form1
         strBuffer = ""
         strBuffer = strBuffer & " Call failed, "
         strBuffer = strBuffer & statusText
-        If _CallSessions(lSessionIdx).GetCollTime = "" Then
-            AddCallToHistory(callTyp & "/" & "NA", _CallSessions(lSessionIdx).GetCollTime())
+        If _CallSessions(lSessionIdx).GetCallTime = "" Then
+            AddCallToHistory(callTyp & "/" & "NA", _CallSessions(lSessionIdx).GetCallTime())
         Else
-            AddCallToHistory(callTyp & "/" & "A", _CallSessions(lSessionIdx).GetCollTime())
+            AddCallToHistory(callTyp & "/" & "A", _CallSessions(lSessionIdx).GetCallTime())
 
         End If
 
@@ -460,11 +460,11 @@ Public Class Form1
         End If
 
         strBuffer = ""
-        strBuffer = strBuffer & " Call closed (" & _CallSessions(lSessionIdx).GetCollTime() & ")"
-        If _CallSessions(lSessionIdx).GetCollTime = "" Then
-            AddCallToHistory(callTyp & "/" & "NA", _CallSessions(lSessionIdx).GetCollTime())
+        strBuffer = strBuffer & " Call closed (" & _CallSessions(lSessionIdx).GetCallTime() & ")"
+        If _CallSessions(lSessionIdx).GetCallTime = "" Then
+            AddCallToHistory(callTyp & "/" & "NA", _CallSessions(lSessionIdx).GetCallTime())
         Else
-            AddCallToHistory(callTyp & "/" & "A", _CallSessions(lSessionIdx).GetCollTime())
+            AddCallToHistory(callTyp & "/" & "A", _CallSessions(lSessionIdx).GetCallTime())
         End If
         _CallSessions(lSessionIdx).Reset()
 
@@ -1596,7 +1596,7 @@ Public Class Form1
             Return
         End If
 
-        If (_CallSessions(_CurrentlyLine).GetAnsverState()) Then
+        If (_CallSessions(_CurrentlyLine).GetAnswerState()) Then
             Return
         End If
 
@@ -1606,7 +1606,7 @@ Public Class Form1
             sndPlaySound("sound\a.wav", 1)
             _CallSessions(_CurrentlyLine).SetRecvCallState(False)
             _CallSessions(_CurrentlyLine).SetSessionState(True)
-            _CallSessions(_CurrentlyLine).SetAnsverState(True)
+            _CallSessions(_CurrentlyLine).SetAnswerState(True)
 
             _core.answerCall(_CallSessions(_CurrentlyLine).GetSessionId())
 
@@ -1687,7 +1687,7 @@ Public Class Form1
 
         If (_CallSessions(_CurrentlyLine).GetRecvCallState()) Then
 
-            AddCallToHistory(callTyp & "/" & "NA", _CallSessions(_CurrentlyLine).GetCollTime())
+            AddCallToHistory(callTyp & "/" & "NA", _CallSessions(_CurrentlyLine).GetCallTime())
 
             _core.rejectCall(_CallSessions(_CurrentlyLine).GetSessionId(), 486, "Busy here")
             _CallSessions(_CurrentlyLine).Reset()
@@ -1705,12 +1705,12 @@ Public Class Form1
 
             strBuffer = ""
 
-            If _CallSessions(_CurrentlyLine).GetCollTime <> "" Then
-                strBuffer = strBuffer & " Hang up (" & _CallSessions(_CurrentlyLine).GetCollTime() & ")"
-                AddCallToHistory(callTyp & "/" & "A", _CallSessions(_CurrentlyLine).GetCollTime())
+            If _CallSessions(_CurrentlyLine).GetCallTime <> "" Then
+                strBuffer = strBuffer & " Hang up (" & _CallSessions(_CurrentlyLine).GetCallTime() & ")"
+                AddCallToHistory(callTyp & "/" & "A", _CallSessions(_CurrentlyLine).GetCallTime())
             Else
                 strBuffer = strBuffer & " Hang up"
-                AddCallToHistory(callTyp & "/" & "NA", _CallSessions(_CurrentlyLine).GetCollTime())
+                AddCallToHistory(callTyp & "/" & "NA", _CallSessions(_CurrentlyLine).GetCallTime())
             End If
 
             ListBoxSIPLog.Items.Add(strBuffer)
@@ -1898,11 +1898,11 @@ Public Class Form1
             Timer1.Interval = 5000
         End If
 
-        If _CallSessions(1).GetSessionState() And _CallSessions(1).GetAnsverState = False Then
+        If _CallSessions(1).GetSessionState() And _CallSessions(1).GetAnswerState = False Then
             Dim sSound As String
             sSound = "sound\ringing.wav"
             sndPlaySound(sSound, 1)
-        ElseIf _CallSessions(_CurrentlyLine).GetRecvCallState() And _CallSessions(1).GetAnsverState = False Then
+        ElseIf _CallSessions(_CurrentlyLine).GetRecvCallState() And _CallSessions(1).GetAnswerState = False Then
             Dim sSound As String
             sSound = "sound\ringin.wav"
             sndPlaySound(sSound, 1)
@@ -2032,8 +2032,8 @@ Public Class Form1
         End If
 
     End Sub
-    Private Sub CollTime_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CollTime.Click
-        CollTime.Text = ""
+    Private Sub CallTime_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CallTime.Click
+        CallTime.Text = ""
     End Sub
 
     Public Sub New()
@@ -2057,10 +2057,10 @@ Public Class Form1
         End If
 
         If Not _SIPInited Or Not _SIPLogined Then Exit Sub
-        If _CallSessions(_CurrentlyLine).GetAnsverState = True Then
-            CollTime.Text = _CallSessions(_CurrentlyLine).GetCollTime()
+        If _CallSessions(_CurrentlyLine).GetAnswerState = True Then
+            CallTime.Text = _CallSessions(_CurrentlyLine).GetCallTime()
         Else
-            If Not CollTime.Text = "" Then CollTime.Text = ""
+            If Not CallTime.Text = "" Then CallTime.Text = ""
         End If
 
     End Sub

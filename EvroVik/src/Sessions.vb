@@ -1,5 +1,5 @@
 ''' <summary>
-''' Holds one call line's state. mSessionId 0 and a StartCollTime of Nothing are the values Reset
+''' Holds one call line's state. mSessionId 0 and a StartCallTime of Nothing are the values Reset
 ''' restores.
 ''' </summary>
 Public Class Sessions
@@ -7,20 +7,20 @@ Public Class Sessions
     Dim mHoldState As Boolean = False
     Dim mSessionState As Boolean = False
     Dim mRecvCallState As Boolean = False
-    Dim mAnsverState As Boolean = False
-    Dim CollTime As String
-    Dim StartCollTime As Date
-    Public Function GetCollTime() As String
+    Dim mAnswerState As Boolean = False
+    Dim CallTime As String
+    Dim StartCallTime As Date
+    Public Function GetCallTime() As String
         ' Never answered since the last Reset, so no duration is shown.
-        If mAnsverState = False And StartCollTime = Nothing Then
+        If mAnswerState = False And StartCallTime = Nothing Then
             Return ""
-        ElseIf mAnsverState = False And StartCollTime <> Nothing Then
-            Return CollTime
+        ElseIf mAnswerState = False And StartCallTime <> Nothing Then
+            Return CallTime
         Else
             ' Live duration as mm:ss from the TimeSpan's Minutes and Seconds parts. For example,
             ' 125 seconds gives "02:05". Minutes is only the 0-59 part, so whole hours do not
             ' appear. Both parts come from one reading of the clock.
-            Dim span As TimeSpan = DateAndTime.Now.Subtract(StartCollTime)
+            Dim span As TimeSpan = DateAndTime.Now.Subtract(StartCallTime)
             Return IIf(span.Minutes > 9, span.Minutes, "0" & span.Minutes) & ":" & IIf(span.Seconds > 9, span.Seconds, "0" & span.Seconds)
         End If
     End Function
@@ -48,29 +48,29 @@ Public Class Sessions
     Public Function GetHoldState() As Boolean
         Return mHoldState
     End Function
-    Public Sub SetAnsverState(ByVal AnsverState As Boolean)
-        mAnsverState = AnsverState
-        ' True starts the clock. False stores the formatted elapsed time in CollTime for
-        ' GetCollTime to return later.
-        If AnsverState = True Then
-            StartCollTime = DateTime.Now
+    Public Sub SetAnswerState(ByVal AnswerState As Boolean)
+        mAnswerState = AnswerState
+        ' True starts the clock. False stores the formatted elapsed time in CallTime for
+        ' GetCallTime to return later.
+        If AnswerState = True Then
+            StartCallTime = DateTime.Now
         Else
-            Dim span As TimeSpan = DateAndTime.Now.Subtract(StartCollTime)
-            CollTime = IIf(span.Minutes > 9, span.Minutes, "0" & span.Minutes) & ":" & IIf(span.Seconds > 9, span.Seconds, "0" & span.Seconds)
+            Dim span As TimeSpan = DateAndTime.Now.Subtract(StartCallTime)
+            CallTime = IIf(span.Minutes > 9, span.Minutes, "0" & span.Minutes) & ":" & IIf(span.Seconds > 9, span.Seconds, "0" & span.Seconds)
         End If
     End Sub
-    Public Function GetAnsverState() As Boolean
-        Return mAnsverState
+    Public Function GetAnswerState() As Boolean
+        Return mAnswerState
     End Function
     Public Sub Reset()
         mSessionState = False
         mRecvCallState = False
         mHoldState = False
-        mAnsverState = False
+        mAnswerState = False
         mSessionId = 0
-        ' With Option Strict off, 0 becomes the string "0". GetCollTime still returns "" because
-        ' StartCollTime is cleared next.
-        CollTime = 0
-        StartCollTime = Nothing
+        ' With Option Strict off, 0 becomes the string "0". GetCallTime still returns "" because
+        ' StartCallTime is cleared next.
+        CallTime = 0
+        StartCallTime = Nothing
     End Sub
 End Class

@@ -24,7 +24,7 @@ Public Class CallTests
             App.WaitLog(" Ringing...")
             far.Core.answerCall(far.SessionId)
             App.WaitLog(" Call established")
-            App.WaitUntil(Function() App.Run(Function() App.Form.CollTime.Text) Like "00:0#")
+            App.WaitUntil(Function() App.Run(Function() App.Form.CallTime.Text) Like "00:0#")
             App.Run(Sub() App.Form.Button5.PerformClick())
             far.WaitFor("dtmf 5")
             far.Core.sendDtmf(far.SessionId, "#"c)

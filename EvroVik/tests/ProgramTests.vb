@@ -15,7 +15,7 @@ Public Class ProgramTests
     <Fact>
     Public Sub StartShowsTheSkinnedWindowAndTheAccountDialogSavesTheAccount()
         Assert.True(App.Run(Function() App.Form.Visible))
-        Assert.True(App.Run(Function() App.Form.UserControl11.Controls.Find("Label1", True).Any(Function(l) l.Text = "SIP-System")))
+        Assert.True(App.Run(Function() App.Form.FormSkin1.Controls.Find("Label1", True).Any(Function(l) l.Text = "SIP-System")))
         Assert.Equal(4, App.AccountTabs)
         Dim ini As String = File.ReadAllText(IniPath)
         Assert.Contains("SIP=1001", ini)
@@ -174,7 +174,7 @@ Public Class ProgramTests
             App.WaitUntil(Function() App.Run(Function() App.Form.TextBoxPhoneNumber.Text) = "5")
             Assert.DoesNotContain("Registration...", App.Log())
             ' The skin's minimize button sends it to the tray too, and the icon brings it back.
-            App.Run(Sub() App.Click(App.Form.UserControl11.Controls.Find("PictureBox6", True).First()))
+            App.Run(Sub() App.Click(App.Form.FormSkin1.Controls.Find("PictureBox6", True).First()))
             App.WaitUntil(Function() Not App.Run(Function() App.Form.Visible))
             App.Run(Sub() trayClick.Invoke(App.Form.NotifyIcon1, {EventArgs.Empty}))
             App.WaitUntil(Function() XDoTool("search --onlyvisible --name ^SIP-System$") <> "")
@@ -214,7 +214,7 @@ Public Class ProgramTests
 
     <Fact>
     Public Sub SkinTitleMovesAndMinimizesTheWindow()
-        Dim skin As Control = App.Form.UserControl11
+        Dim skin As Control = App.Form.FormSkin1
         Dim title As Control = App.Run(Function() skin.Controls.Find("Panel5", True).First())
         Dim start As Point = App.Run(Function() App.Form.Location)
         App.Run(Sub()

@@ -116,7 +116,6 @@ Public Class Form1
         SIP_UnRegistr()
         Dim countitem As Integer, i As Integer
         Dim seq As String
-        Dim s As String
         Dim Sn As String
         Dim Value As String
 
@@ -846,7 +845,6 @@ Public Class Form1
 
     Public Function onRecvDtmfTone(ByVal callbackObject As Integer, ByVal sessionId As Integer, ByVal tone As Integer) As Integer
         Dim buffer As String
-        Dim strSessionId As String
         Dim lSessionIdx As Long
         Dim foundSession As Boolean
         Dim strBuffer As String
@@ -878,8 +876,6 @@ Public Class Form1
             buffer = "#"
         End If
 
-
-        strSessionId = sessionId
 
         strBuffer = "Received DTMF tone: "
         strBuffer = strBuffer & buffer
@@ -914,7 +910,6 @@ Public Class Form1
     End Function
 
     Public Function onRecvInfo(ByVal callbackObject As Integer, ByVal sessionId As Integer, ByVal infoMessage As System.Text.StringBuilder) As Integer
-        Dim localErrorCode As Integer
         Dim i As Integer
         Dim bHasSession As Boolean
 
@@ -940,13 +935,11 @@ Public Class Form1
         strBuffer += infoMessage.ToString()
 
         MsgBox(strBuffer)
-        localErrorCode = 0
 
-        Return localErrorCode
+        Return 0
     End Function
 
     Public Function onRecvMessage(ByVal callbackObject As Integer, ByVal sessionId As Integer, ByVal message As System.Text.StringBuilder) As Integer
-        Dim localErrorCode As Integer
         Dim bHasSession As Boolean
         Dim i As Integer
         Dim strBuffer As String
@@ -973,9 +966,7 @@ Public Class Form1
         MsgBox(strBuffer)
 
 
-        localErrorCode = 0
-
-        Return localErrorCode
+        Return 0
 
     End Function
 
@@ -1180,7 +1171,6 @@ Public Class Form1
         Dim transType As TRANSPORT_TYPE
         Dim userDomain As String
         Dim sipServerPort As Integer
-        Dim localErrorCode As Integer
         Dim stunHost As String
         Dim stunPort As Integer
 
@@ -1512,7 +1502,6 @@ Public Class Form1
         Dim transType As TRANSPORT_TYPE
         Dim userDomain As String
         Dim sipServerPort As Integer
-        Dim localErrorCode As Integer
         Dim stunHost As String
         Dim stunPort As Integer
 
@@ -1585,12 +1574,10 @@ Public Class Form1
     End Sub
 
     Public Sub ButtonDial_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonDial.Click
-        Dim i As Integer
         Dim phoneNumber As String
         Dim bSendSDP As Boolean
         Dim lSessionId As Long
         Dim strBuffer As String
-        Dim localErrorCode As Integer
 
         If (Not _SIPInited) Or Not _SIPLogined Then
             Return
@@ -1676,7 +1663,6 @@ Public Class Form1
     End Sub
 
     Private Sub ButtonHangUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonHangUp.Click
-        Dim localErrorCode As Integer
         Dim strBuffer As String
 
         If (Not _SIPInited) Or Not _SIPLogined Then
@@ -1830,7 +1816,6 @@ Public Class Form1
             Dim count As Integer
             Dim Seq As String
             Dim Sn As String
-            Dim Value As String
             For i = 0 To 1
                 _CallSessions(i) = New Sessions()
                 _CallSessions(i).Reset()
@@ -1899,13 +1884,9 @@ Public Class Form1
         End If
 
         If _CallSessions(1).GetSessionState() And _CallSessions(1).GetAnswerState = False Then
-            Dim sSound As String
-            sSound = "sound\ringing.wav"
-            sndPlaySound(sSound, 1)
+            sndPlaySound("sound\ringing.wav", 1)
         ElseIf _CallSessions(_CurrentlyLine).GetRecvCallState() And _CallSessions(1).GetAnswerState = False Then
-            Dim sSound As String
-            sSound = "sound\ringin.wav"
-            sndPlaySound(sSound, 1)
+            sndPlaySound("sound\ringin.wav", 1)
         Else
             If UseUpdate Then
                 UseUpdate = False

@@ -8,7 +8,6 @@ using Skinner.My.Resources;
 
 namespace Skinner
 {
-	[global::Microsoft.VisualBasic.CompilerServices.DesignerGenerated()]
 	public class FormSkin : UserControl
 	{
         internal virtual Panel Panel1
@@ -272,8 +271,8 @@ namespace Skinner
 		[DebuggerNonUserCode()]
 		public FormSkin()
 		{
-			Load += UserControl1_Load;
-			Paint += UserControl1_Paint;
+			Load += FormSkin_Load;
+			Paint += FormSkin_Paint;
 			InitializeComponent();
 		}
 
@@ -380,7 +379,7 @@ namespace Skinner
 			PictureBox1.TabStop = false;
 			Label1.AutoSize = true;
 			Label1.BackColor = Color.Transparent;
-			Label1.Font = new Font("Microsoft Sans Serif", (float)9, FontStyle.Bold, GraphicsUnit.Point, ((byte)(0)));
+			Label1.Font = new Font("Microsoft Sans Serif", 9F, FontStyle.Bold, GraphicsUnit.Point, ((byte)(0)));
 			Label1.ForeColor = Color.White;
 			Label1.Location = new Point(62, 11);
 			Label1.Name = "Label1";
@@ -455,7 +454,7 @@ namespace Skinner
 			PictureBox3.Size = new Size(22, 14);
 			PictureBox3.TabIndex = 0;
 			PictureBox3.TabStop = false;
-			AutoScaleDimensions = new System.Drawing.SizeF((float)6, (float)13);
+			AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
 			AutoScaleMode = AutoScaleMode.Font;
 			BackColor = Color.FromArgb(121, 121, 121);
 			Controls.Add(Panel6);
@@ -481,9 +480,8 @@ namespace Skinner
 			ResumeLayout(false);
 		}
 
-        private int bit;
-        private Point p1;
-        private Point p2;
+        private int dragging;
+        private Point grabPoint;
 
 		private void PictureBox6_MouseDown(object sender, MouseEventArgs e)
 		{
@@ -505,7 +503,7 @@ namespace Skinner
 			PictureBox8.Image = Resources.closeup;
 		}
 
-		private void UserControl1_Load(object sender, EventArgs e)
+		private void FormSkin_Load(object sender, EventArgs e)
 		{
 			this.ParentForm.FormBorderStyle = FormBorderStyle.None;
 			this.Dock = DockStyle.Fill;
@@ -515,7 +513,7 @@ namespace Skinner
 			Label1.ForeColor = Color.DarkOrange;
 		}
 
-		private void UserControl1_Paint(object sender, PaintEventArgs e)
+		private void FormSkin_Paint(object sender, PaintEventArgs e)
 		{
 			this.SendToBack();
 		}
@@ -532,22 +530,21 @@ namespace Skinner
 
 		private void Panel5_MouseDown(object sender, MouseEventArgs e)
 		{
-			bit = 1;
-			p1 = this.ParentForm.Location;
-			p2 = e.Location;
+			dragging = 1;
+			grabPoint = e.Location;
 		}
 
 		private void Panel5_MouseMove(object sender, MouseEventArgs e)
 		{
-			if (bit == 1)
+			if (dragging == 1)
 			{
-				ParentForm.Location += (Size)(e.Location - (Size)p2);
+				ParentForm.Location += (Size)(e.Location - (Size)grabPoint);
 			}
 		}
 
 		private void Panel5_MouseUp(object sender, MouseEventArgs e)
 		{
-			bit = 0;
+			dragging = 0;
 		}
 
 		private void Panel5_Paint(object sender, PaintEventArgs e)
@@ -561,22 +558,21 @@ namespace Skinner
 
 		private void Label1_MouseDown(object sender, MouseEventArgs e)
 		{
-			bit = 1;
-			p1 = this.ParentForm.Location;
-			p2 = e.Location;
+			dragging = 1;
+			grabPoint = e.Location;
 		}
 
 		private void Label1_MouseMove(object sender, MouseEventArgs e)
 		{
-			if (bit == 1)
+			if (dragging == 1)
 			{
-				ParentForm.Location += (Size)(e.Location - (Size)p2);
+				ParentForm.Location += (Size)(e.Location - (Size)grabPoint);
 			}
 		}
 
 		private void Label1_MouseUp(object sender, MouseEventArgs e)
 		{
-			bit = 0;
+			dragging = 0;
 		}
 	}
 }

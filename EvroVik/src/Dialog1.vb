@@ -165,13 +165,13 @@ Public Class Dialog1
             CheckBox6.Checked = False
         End If
 
-        Dim iCountAudioInputs As Integer = 0
+        Dim iCountAudioDevices As Integer = 0
         ComboBoxMicrophones.Items.Clear()
         ComboBoxSpeakers.Items.Clear()
 
-        iCountAudioInputs = _deviceManager.getAudioOutputDeviceNums()
+        iCountAudioDevices = _deviceManager.getAudioOutputDeviceNums()
         Dim i As Integer = 0
-        For i = 0 To iCountAudioInputs - 1
+        For i = 0 To iCountAudioDevices - 1
             Dim sb As StringBuilder = New StringBuilder
             ' Length is preset so the buffer already holds 1024 characters, matching the size
             ' passed to the device call.
@@ -197,10 +197,10 @@ Public Class Dialog1
         End If
 
 
-        iCountAudioInputs = _deviceManager.getAudioInputDeviceNums()
+        iCountAudioDevices = _deviceManager.getAudioInputDeviceNums()
 
 
-        For i = 0 To iCountAudioInputs - 1
+        For i = 0 To iCountAudioDevices - 1
             Dim sb As StringBuilder = New StringBuilder
             sb.Length = 1024
 

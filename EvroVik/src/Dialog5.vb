@@ -8,20 +8,20 @@ Public Class Dialog5
     ''' </summary>
     Private Sub Dialog5_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
 
-        Dim const_I, I As Integer
+        Dim Row, I As Integer
         Dim App As String
         Dim Key As String
-        Dim Status As Boolean
+        Dim NameBlank As Boolean
 
         ' Deletion uses the load rule: at most indices 0 to 1000, stopping at the first index
         ' where both name and phone are blank.
         For I = 0 To 1000
             App = ("PHONEBOOK")
             Key = ("Name" & I)
-            Status = (Trim(GetKeyStr(App, Key)) = "")
+            NameBlank = (Trim(GetKeyStr(App, Key)) = "")
             App = ("PHONEBOOK")
             Key = ("Phone" & I)
-            If (Status And Trim(GetKeyStr(App, Key)) = "") Then
+            If (NameBlank And Trim(GetKeyStr(App, Key)) = "") Then
                 Exit For
             End If
             App = ("PHONEBOOK")
@@ -35,16 +35,16 @@ Public Class Dialog5
         ' Keys are renumbered from 0 in grid order, so a deleted row leaves no gap. A row whose name
         ' and phone are both blank is left out, as load would stop at it.
         I = 0
-        For const_I = 0 To DataGridView1.Rows.Count - 1
-            If Trim(DataGridView1.Item(0, const_I).Value & "") = "" And Trim(DataGridView1.Item(1, const_I).Value & "") = "" Then Continue For
+        For Row = 0 To DataGridView1.Rows.Count - 1
+            If Trim(DataGridView1.Item(0, Row).Value & "") = "" And Trim(DataGridView1.Item(1, Row).Value & "") = "" Then Continue For
             App = ("PHONEBOOK")
             Key = ("Name" & I)
-            SetKeyString(App, Key, DataGridView1.Item(0, const_I).Value)
+            SetKeyString(App, Key, DataGridView1.Item(0, Row).Value)
             App = ("PHONEBOOK")
             Key = ("Phone" & I)
-            SetKeyString(App, Key, DataGridView1.Item(1, const_I).Value)
+            SetKeyString(App, Key, DataGridView1.Item(1, Row).Value)
             I += 1
-        Next const_I
+        Next Row
 
     End Sub
 
@@ -62,11 +62,11 @@ Public Class Dialog5
         For I = 0 To 1000
             App = ("PHONEBOOK")
             Key = ("Name" & I)
-            Dim bBoolean_01 As Boolean
-            bBoolean_01 = (Trim(GetKeyStr(App, Key)) = "")
+            Dim NameBlank As Boolean
+            NameBlank = (Trim(GetKeyStr(App, Key)) = "")
             App = ("PHONEBOOK")
             Key = ("Phone" & I)
-            If (bBoolean_01 And Trim(GetKeyStr(App, Key)) = "") Then
+            If (NameBlank And Trim(GetKeyStr(App, Key)) = "") Then
                 Exit For
             End If
             DataGridView1.Rows().Add()
@@ -93,21 +93,21 @@ Public Class Dialog5
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         Dim SelIndex As Integer
-        SelIndex = CInt(DataGridView1.CurrentRow.Index.ToString)
+        SelIndex = DataGridView1.CurrentRow.Index
         Form1.TextBoxPhoneNumber.Text = DataGridView1.Item(1, SelIndex).Value
 
         Dim I As Integer
         Dim App As String
         Dim Key As String
-        Dim Status As Boolean
+        Dim NameBlank As Boolean
 
         For I = 0 To 1000
             App = ("PHONEBOOK")
             Key = ("Name" & I)
-            Status = (Trim(GetKeyStr(App, Key)) = "")
+            NameBlank = (Trim(GetKeyStr(App, Key)) = "")
             App = ("PHONEBOOK")
             Key = ("Phone" & I)
-            If (Status And Trim(GetKeyStr(App, Key)) = "") Then
+            If (NameBlank And Trim(GetKeyStr(App, Key)) = "") Then
                 Exit For
             End If
             App = ("PHONEBOOK")
@@ -144,19 +144,15 @@ Public Class Dialog5
                 Exit Sub
             Else
                 Form1.TextBoxPhoneNumber.Text = Trim(CStr(DataGridView1.Item(1, e.RowIndex).Value))
-                Dim obSender As New System.Object
-                Dim evArgs As New System.EventArgs
-                Form1.Button14_Click(obSender, evArgs)
+                Form1.Button14_Click(New Object, New EventArgs)
             End If
         End If
 
         If e.ColumnIndex = 3 Then
             Form1.TextBoxPhoneNumber.Text = Trim(CStr(DataGridView1.Item(1, e.RowIndex).Value))
-            Dim obSender As New System.Object
-            Dim evArgs As New System.EventArgs
             ' Closing first runs FormClosed, so the list is saved before dialing starts.
             Me.Close()
-            Form1.ButtonDial_Click(obSender, evArgs)
+            Form1.ButtonDial_Click(New Object, New EventArgs)
         End If
 
     End Sub

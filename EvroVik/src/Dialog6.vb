@@ -9,21 +9,15 @@ Public Class Dialog6
             ' Numbers shorter than 9 characters get no message. The call column has no such limit.
             If Len(Trim(DataGridView1.Item(1, e.RowIndex).Value)) < 9 Then Exit Sub
             Form1.TextBoxPhoneNumber.Text = Trim(DataGridView1.Item(1, e.RowIndex).Value)
-
-            Dim b As New Object()
-            Dim e1 As New EventArgs()
-            Form1.Button14_Click(b, e1)
+            Form1.Button14_Click(New Object, New EventArgs)
 
         End If
         If e.ColumnIndex = 5 Then
             Form1.TextBoxPhoneNumber.Text = Trim(DataGridView1.Item(1, e.RowIndex).Value)
-
-            Dim b As New Object()
-            Dim e1 As New EventArgs()
             ' Closing first runs FormClosed, which rewrites the stored history from the grid
             ' before the dial starts.
             Me.Close()
-            Form1.ButtonDial_Click(b, e1)
+            Form1.ButtonDial_Click(New Object, New EventArgs)
 
 
         End If
@@ -39,7 +33,7 @@ Public Class Dialog6
         ' rows have been removed.
         Dim i As Integer
         i = 0
-        Dim ii As Integer
+        Dim row As Integer
         Do
             If Trim(GetKeyStr("HISTORY", "TYP" & CStr(i))) = "" Then Exit Do
             DeleteKey("HISTORY", "TYP" & CStr(i))
@@ -49,26 +43,26 @@ Public Class Dialog6
             i = i + 1
         Loop While i <= 10000
 
-        ' Only the newest 1000 rows are kept, renumbered from 0. With 1200 rows, iii is 200, rows
+        ' Only the newest 1000 rows are kept, renumbered from 0. With 1200 rows, skipped is 200, rows
         ' 200 to 1199 go to keys 0 to 999, and HistCount ends as 1000.
         If DataGridView1.Rows.Count > 1000 Then
-            Dim iii As Integer
-            iii = DataGridView1.Rows.Count - 1000
-            For ii = iii To DataGridView1.Rows.Count - 1
-                SetKeyString("HISTORY", "TYP" & CStr(ii - iii), DataGridView1.Item(0, ii).Value)
-                SetKeyString("HISTORY", "Phone" & CStr(ii - iii), DataGridView1.Item(1, ii).Value)
-                SetKeyString("HISTORY", "Time" & CStr(ii - iii), DataGridView1.Item(2, ii).Value)
-                SetKeyString("HISTORY", "Dur" & CStr(ii - iii), DataGridView1.Item(3, ii).Value)
-            Next ii
-            HistCount = ii - iii
+            Dim skipped As Integer
+            skipped = DataGridView1.Rows.Count - 1000
+            For row = skipped To DataGridView1.Rows.Count - 1
+                SetKeyString("HISTORY", "TYP" & CStr(row - skipped), DataGridView1.Item(0, row).Value)
+                SetKeyString("HISTORY", "Phone" & CStr(row - skipped), DataGridView1.Item(1, row).Value)
+                SetKeyString("HISTORY", "Time" & CStr(row - skipped), DataGridView1.Item(2, row).Value)
+                SetKeyString("HISTORY", "Dur" & CStr(row - skipped), DataGridView1.Item(3, row).Value)
+            Next row
+            HistCount = row - skipped
         Else
-            For ii = 0 To DataGridView1.Rows.Count - 1
-                SetKeyString("HISTORY", "TYP" & CStr(ii), DataGridView1.Item(0, ii).Value)
-                SetKeyString("HISTORY", "Phone" & CStr(ii), DataGridView1.Item(1, ii).Value)
-                SetKeyString("HISTORY", "Time" & CStr(ii), DataGridView1.Item(2, ii).Value)
-                SetKeyString("HISTORY", "Dur" & CStr(ii), DataGridView1.Item(3, ii).Value)
-            Next ii
-            HistCount = ii
+            For row = 0 To DataGridView1.Rows.Count - 1
+                SetKeyString("HISTORY", "TYP" & CStr(row), DataGridView1.Item(0, row).Value)
+                SetKeyString("HISTORY", "Phone" & CStr(row), DataGridView1.Item(1, row).Value)
+                SetKeyString("HISTORY", "Time" & CStr(row), DataGridView1.Item(2, row).Value)
+                SetKeyString("HISTORY", "Dur" & CStr(row), DataGridView1.Item(3, row).Value)
+            Next row
+            HistCount = row
         End If
     End Sub
 
